@@ -30,7 +30,7 @@ Public Class MainWindow
     ''' </summary>
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
     Private Structure SHFILEINFO
-        Public hIcon As Integer
+        Public hIcon As IntPtr
         Public iIcon As Integer
         Public dwAttributes As Integer
         <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=260)> _
@@ -83,6 +83,7 @@ Public Class MainWindow
         '--- set transfer mode 
         If ini.GetString("Helper Info", "TransferMode", "0") = "1" Then
             HTTPToolStripMenuItem.Checked = True
+            g_TransferMode = TransferMode.modeHTTP
         End If
         '--- check to see if store directory is present
         Try
@@ -326,7 +327,7 @@ Public Class MainWindow
         fileType = CStr(file.szTypeName)
         '--- Get the system icon 
         Dim icoFile As Icon
-        icoFile = System.Drawing.Icon.FromHandle(New IntPtr(file.hIcon))
+        icoFile = System.Drawing.Icon.FromHandle(file.hIcon)
         '--- Add that icon to the imagelist 
         imlLaunchPad.Images.Add(icoFile)
         Dim launchItem As ListViewItem
@@ -487,7 +488,7 @@ Public Class MainWindow
         ByVal e As System.EventArgs) Handles LAUNCHToolStripMenuItem.Click
 
         ' The help link carries the OS type and the running version as query values.
-        System.Diagnostics.Process.Start(HELP_URL & "?OSType=WIN&SWVersion=" & My.Application.Info.Version.ToString & "#helper")
+        Process.Start(HELP_URL & "?OSType=WIN&SWVersion=" & My.Application.Info.Version.ToString & "#helper")
     End Sub
 
     Private Sub ClearToolStripMenuItem_Click( _

@@ -160,8 +160,8 @@ Declare Function FindExecutable Lib "shell32" Alias "FindExecutableA" ( _
         ByVal sResult as string) as IntPtr
 
 Declare Auto Function FindWindow Lib "user32.dll" ( _
-        ByVal lpClassName As String, _
-        ByVal lpWindowName As String) As IntPtr
+        <MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, _
+        <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowName As String) As IntPtr
 
     Public Function RMNULL(ByVal Buffer As String) As String
         ' removes null characters from a string
