@@ -368,7 +368,7 @@ Public Class MainWindow
         If lvLaunchPad.Items.Count > 0 Then
             ' The selection moves to the item before the last removed position, and slot 1 is
             ' treated as slot 2. When the removed position was 0, nothing is selected.
-            If NewSelection = 1 Then
+            If NewSelection = 1 And lvLaunchPad.Items.Count > 1 Then
                 NewSelection = 2
             End If
             If NewSelection <> 0 Then

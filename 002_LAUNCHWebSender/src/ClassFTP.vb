@@ -303,7 +303,7 @@ ERR_LSITELOGIN:
             '  do nothing
         Else
             If m_iResponse = FTPResponse.FTP_CONTINUE Then
-                SendCommand("PASS " & m_firewall_user)
+                SendCommand("PASS " & m_firewall_pass)
                 If (m_iResponse = FTPResponse.FTP_CONTINUE) Or (m_iResponse = FTPResponse.FTP_COMPLETE) Then
                     '  do nothing
                 Else

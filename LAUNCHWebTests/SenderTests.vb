@@ -1,0 +1,281 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+Imports LAUNCH_Web_Sender
+
+''' <summary>Debian's pyftpdlib on 127.0.0.1 and a free port, with one user and a writable folder.</summary>
+Public Class FtpServer
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer = FreePort()
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "launchweb-ftp-" & Guid.NewGuid().ToString("N"))
+    Private m_Process As System.Diagnostics.Process
+
+    Public Sub New(ByVal user As String, ByVal password As String)
+        Directory.CreateDirectory(Path.Combine(Root, "pub/incoming"))
+        Dim psi As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u ""{2}"" -P ""{3}""", Port, Root, user, password))
+        psi.UseShellExecute = False
+        psi.RedirectStandardError = True
+        m_Process = System.Diagnostics.Process.Start(psi)
+        m_Process.BeginErrorReadLine()
+        For i As Integer = 1 To 100
+            Try
+                Using c As New TcpClient("127.0.0.1", Port)
+                End Using
+                Exit Sub
+            Catch
+                Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    Public Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not m_Process.HasExited Then m_Process.Kill()
+    End Sub
+
+End Class
+
+''' <summary>Records what ClassFTP or ClassHTTP raise.</summary>
+Public Class TransferEvents
+    Public Modes As New List(Of AppMode)
+    Public TimerStarts As Integer
+    Public Progress As Integer
+    Public Log As String = ""
+    Public WithEvents Ftp As New ClassFTP
+    Public WithEvents Http As New ClassHTTP
+
+    Private Sub OnMode(ByVal Mode As AppMode) Handles Ftp.SetMode, Http.SetMode
+        Modes.Add(Mode)
+    End Sub
+    Private Sub OnTimer() Handles Ftp.EnableTimer, Http.EnableTimer
+        TimerStarts += 1
+    End Sub
+    Private Sub OnProgress(ByVal Status As String, ByVal Percent As Short) Handles Ftp.FTPTransferProgress, Http.HTTPTransferProgress
+        Progress += 1
+    End Sub
+    Private Sub OnLog(ByVal Message As String, ByVal ErrorCode As Integer, ByVal ShowUser As Boolean) Handles Ftp.ProtocolLog, Http.ProtocolLog
+        Log &= Message & vbLf
+    End Sub
+    Public ReadOnly Property LastMode() As AppMode
+        Get
+            Return Modes(Modes.Count - 1)
+        End Get
+    End Property
+End Class
+
+''' <summary>The Sender's transfer classes, zip step and queues, each as MainWindow calls it.</summary>
+<Collection("UI")>
+Public Class SenderPartsTests
+
+    Private m_Folder As String = NewDataFolder()
+
+    Private Function Payload(ByVal name As String, ByVal size As Integer) As String
+        Dim data(size - 1) As Byte
+        Dim r As New Random(size)
+        r.NextBytes(data)
+        Dim f As String = m_Folder & name
+        File.WriteAllBytes(f, data)
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub Ftp_PassiveAndActiveUploadsArriveByteForByte()
+        Using server As New FtpServer("joe", "pw1")
+            For Each passive As Boolean In New Boolean() {True, False}
+                Dim ev As New TransferEvents
+                Dim f As String = Payload(If(passive, "pasv.zip", "port.zip"), 20000)
+                ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/pub/incoming", passive, FirewallType.ftNone)
+                ev.Ftp.onLogon()
+                Assert.Equal(AppMode.modeLoginSuccess, ev.LastMode)
+                ev.Ftp.onTransfer(f)
+                ev.Ftp.CloseConnection()
+                Assert.Equal(AppMode.modeTransferSuccess, ev.LastMode)
+                Assert.Equal(2, ev.TimerStarts)
+                Assert.True(ev.Progress > 0)
+                Assert.DoesNotContain("Switching", ev.Log)
+                Assert.Equal(File.ReadAllBytes(f), File.ReadAllBytes(Path.Combine(server.Root, "pub/incoming", Path.GetFileName(f))))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Ftp_WrongPasswordOrMissingFolderFails()
+        Using server As New FtpServer("joe", "pw1")
+            Dim ev As New TransferEvents
+            ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "wrong", "", "", "/pub/incoming", True, FirewallType.ftNone)
+            ev.Ftp.onLogon()
+            Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
+            Assert.Equal(1, ev.TimerStarts)
+
+            ev = New TransferEvents
+            ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/no/such/folder", True, FirewallType.ftNone)
+            ev.Ftp.onLogon()
+            ev.Ftp.onTransfer(Payload("x.zip", 10))
+            ev.Ftp.CloseConnection()
+            Assert.Equal(AppMode.modeTransferFail, ev.LastMode)
+            Assert.Equal(2, ev.TimerStarts)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Ftp_FirewallLoginsSendTheirCommands()
+        Dim expected As New Dictionary(Of FirewallType, String)
+        expected(FirewallType.ftSite) = "USER fu|PASS fp|SITE 127.0.0.1|USER u|PASS p"
+        expected(FirewallType.ftUserAfterLogin) = "USER fu|PASS fp|USER u@127.0.0.1|PASS p"
+        expected(FirewallType.ftProxyOpen) = "OPEN fw.host|USER u|PASS p"
+        expected(FirewallType.ftTransparent) = "USER fu|PASS fp|USER u|PASS p"
+        expected(FirewallType.ftUserNoLogin) = "USER u@127.0.0.1|PASS p"
+        expected(FirewallType.ftFUserAtHost) = "USER fu@127.0.0.1|PASS fp|USER u|PASS p"
+        expected(FirewallType.ftUserAtHostFUser) = "USER u@127.0.0.1 fu|PASS p|ACCT fp"
+        expected(FirewallType.ftUserAtFUserAtHost) = "USER u@fu@127.0.0.1|PASS p@fp"
+        expected(FirewallType.ftRaptor) = "USER u fu|PASS p|ACCT fp"
+        For Each kv As KeyValuePair(Of FirewallType, String) In expected
+            ' A scripted control connection: 220 to greet, 331 to every command, which lets each
+            ' login go through all of its steps.
+            Dim listener As New TcpListener(IPAddress.Loopback, 0)
+            listener.Start()
+            Dim commands As New List(Of String)
+            Dim script As New Thread(Sub()
+                                         Using c As TcpClient = listener.AcceptTcpClient(), s As NetworkStream = c.GetStream()
+                                             Dim r As New StreamReader(s)
+                                             Dim w As New StreamWriter(s) With {.AutoFlush = True, .NewLine = vbCrLf}
+                                             w.WriteLine("220 ready")
+                                             Dim line As String = r.ReadLine()
+                                             While line IsNot Nothing AndAlso line <> "QUIT"
+                                                 commands.Add(line)
+                                                 w.WriteLine("331 go on")
+                                                 line = r.ReadLine()
+                                             End While
+                                             w.WriteLine("221 bye")
+                                         End Using
+                                     End Sub)
+            script.Start()
+            Dim ev As New TransferEvents
+            Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+            ev.Ftp.Initialize("fw.host", 21, "127.0.0.1", port, "u", "p", "fu", "fp", "/", True, kv.Key)
+            ev.Ftp.onLogon()
+            ev.Ftp.CloseConnection()
+            script.Join(5000)
+            listener.Stop()
+            Assert.Equal(kv.Value, String.Join("|", commands))
+            Assert.Equal(AppMode.modeLoginSuccess, ev.LastMode)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Zip_CompressFilesAsThePrepareQueueCallsIt()
+        MainForm = New MainWindow
+        Dim a As String = Payload("a.doc", 5000)
+        Dim job As String = WriteJob(m_Folder, "job3.txt", "FilePrefix=job3", "File1=" & a)
+        Dim zip As String = m_Folder & "job3.zip"
+        Assert.True(Compression.Zip.CompressFiles(New String() {a, job}, zip, 9, "", Compression.Zip.PathType.None, True, False))
+        Assert.True(Compression.Zip.VerifyArchive(zip, True))
+        Dim z As New ICSharpCode.SharpZipLib.Zip.ZipFile(zip)
+        Assert.NotNull(z.GetEntry("a.doc"))
+        Assert.NotNull(z.GetEntry("job3.txt"))
+        Assert.False(z.GetEntry("a.doc").IsCrypted)
+        z.Close()
+
+        Assert.True(Compression.Zip.CompressFiles(New String() {a, job}, zip, 9, DeCrypt("frperg"), Compression.Zip.PathType.None, True, False))
+        z = New ICSharpCode.SharpZipLib.Zip.ZipFile(zip)
+        Assert.True(z.GetEntry("a.doc").IsCrypted)
+        z.Password = "secret"
+        Assert.True(z.TestArchive(True))
+        z.Close()
+
+        Assert.False(Compression.Zip.CompressFiles(New String() {a, m_Folder & "gone.doc"}, m_Folder & "bad.zip", 9, "", Compression.Zip.PathType.None, True, False))
+        Assert.False(File.Exists(m_Folder & "bad.zip"))
+    End Sub
+
+    ''' <summary>Both parts keep a copy of LaunchQueues; the same rules hold for each.</summary>
+    <Fact>
+    Public Sub Queues_AddCountRemoveShuffleAndClear()
+        For Each q As Object In New Object() {New LaunchQueues(LaunchQueues.QueueType.qPrepare, m_Folder), _
+                                              New LAUNCH_Web_Helper.LaunchQueues(LAUNCH_Web_Helper.LaunchQueues.QueueType.qPrepare, m_Folder)}
+            Assert.Equal(0, q.Count())
+            Assert.Equal("<<EOF>>", q.GetNextDoc())
+            Dim one As String = WriteJob(m_Folder, "one.txt", "FilePrefix=one")
+            File.WriteAllText(m_Folder & "one.zip", "z")
+            q.Add(one)
+            q.Add(m_Folder & "two.txt")
+            Assert.Equal(2, q.Count())
+            q.Shuffle()
+            Assert.Equal(m_Folder & "two.txt", q.GetNextDoc())
+            Assert.Equal(m_Folder & "two.txt", q.Remove())
+            Assert.Equal(one, q.GetNextDoc())
+            Assert.Equal(1, q.Clear(True))
+            Assert.False(File.Exists(one))
+            Assert.False(File.Exists(m_Folder & "one.zip"))
+            Assert.False(File.Exists(m_Folder & "Prepare.lch"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Http_UploadArrivesByteForByteWithItsSubmitTime()
+        Dim port As Integer = FtpServer.FreePort()
+        Dim store As String = m_Folder & "portal"
+        Dim page As New UploadPage.UploadPage(port, store, "/JobUpload.asp", "Helper", "pw2")
+        page.Start()
+        Try
+            Dim ev As New TransferEvents
+            ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", port, "Helper", "pw2")
+            ev.Http.TestConnection()
+            Assert.Equal(AppMode.modeLoginSuccess, ev.LastMode)
+            Dim f As String = Payload("job4.zip", 50000)
+            Dim item(1) As ClassHTTP.UploadItem
+            item(0).FieldName = "File1_SubmitTime"
+            item(0).FieldValue = "12/15/2026 10:00:00"
+            item(0).FieldType = ClassHTTP.FormFieldType.typeField
+            item(1).FieldName = "File1"
+            item(1).FieldValue = f
+            item(1).FieldType = ClassHTTP.FormFieldType.typeUpload
+            ev.Http.OnTransfer(item)
+            Assert.Equal(AppMode.modeTransferSuccess, ev.LastMode)
+            Assert.Equal(2, ev.TimerStarts)
+            Assert.True(ev.Progress > 1)
+            Assert.Equal(File.ReadAllBytes(f), File.ReadAllBytes(Path.Combine(store, "job4.zip")))
+            Assert.Equal("File1_SubmitTime=12/15/2026 10:00:00", File.ReadAllText(Path.Combine(store, "form.txt")).Trim())
+        Finally
+            page.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Http_WrongPasswordNoServerOrUnknownPageFails()
+        Dim port As Integer = FtpServer.FreePort()
+        Dim page As New UploadPage.UploadPage(port, m_Folder & "portal", "/JobUpload.asp", "Helper", "pw2")
+        page.Start()
+        Try
+            Dim ev As New TransferEvents
+            ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", port, "Helper", "wrong")
+            ev.Http.TestConnection()
+            Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
+
+            ev = New TransferEvents
+            ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", FtpServer.FreePort(), "Helper", "pw2")
+            ev.Http.TestConnection()
+            Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
+
+            ev = New TransferEvents
+            ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/Elsewhere.asp", "N", port, "Helper", "pw2")
+            Dim item(0) As ClassHTTP.UploadItem
+            item(0).FieldName = "File1"
+            item(0).FieldValue = Payload("job5.zip", 100)
+            item(0).FieldType = ClassHTTP.FormFieldType.typeUpload
+            ev.Http.OnTransfer(item)
+            Assert.Equal(AppMode.modeTransferFail, ev.LastMode)
+            Assert.Equal(1, ev.TimerStarts)
+        Finally
+            page.Stop()
+        End Try
+    End Sub
+
+End Class
