@@ -30,11 +30,20 @@ Public Class FtpServer
         Next
     End Sub
 
+    ''' <summary>A free port below 32768: the Sender keeps the HTTP port in a Short.</summary>
+    Private Shared r As New Random()
+
     Public Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        While True
+            Dim l As New TcpListener(IPAddress.Loopback, r.Next(20000, 32000))
+            Try
+                l.Start()
+                FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+                l.Stop()
+                Exit Function
+            Catch ex As SocketException
+            End Try
+        End While
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -276,6 +285,100 @@ Public Class SenderPartsTests
         Finally
             page.Stop()
         End Try
+    End Sub
+
+End Class
+
+''' <summary>
+''' The Sender's own flow: MainWindow's Load and its timer states, with the queues in the data
+''' folder; test mode as Load builds it for -test.
+''' </summary>
+<Collection("UI")>
+Public Class SenderFlowTests
+    Implements IDisposable
+
+    Private m_Folder As String = NewDataFolder()
+    Private m_Watcher As New DialogWatcher(DialogResult.No)
+    Private m_Form As New MainWindow
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Watcher.Dispose()
+    End Sub
+
+    ''' <summary>Shows the Sender and pumps its messages until it has closed itself.</summary>
+    Private Sub RunSender()
+        m_Form.Show()
+        PumpUntil(Function() m_Form.IsDisposed OrElse Not m_Form.Visible, 60)
+        Assert.False(m_Form.Visible)
+    End Sub
+
+    ''' <summary>The test queue and test job, as Load makes them for -test, pointed at this machine.</summary>
+    Private Function BuildTestJob(ByVal ParamArray settings() As String) As ClassIniFile
+        m_Form.TransferQueue = New LaunchQueues(LaunchQueues.QueueType.qTest, "")
+        m_Form.TransferQueue.BuildTestQ()
+        Dim job As New ClassIniFile(m_Folder & "0000.txt")
+        For Each s As String In settings
+            job.WriteString("LAUNCH", s.Split("="c)(0), s.Split("="c)(1))
+        Next
+        Return job
+    End Function
+
+    <Fact>
+    Public Sub EmptyQueues_ClosesItself()
+        RunSender()
+        Assert.Equal("", ReadLog(m_Folder))
+    End Sub
+
+    <Fact>
+    Public Sub PrepareJobWithWrongLicence_IsLoggedAndRemoved()
+        Dim job As String = WriteJob(m_Folder, "job6.txt", "FilePrefix=job6", "LicField1=Company", "Company=ACME", "LicKey=WRONG")
+        File.WriteAllText(m_Folder & "Prepare.lch", job & vbLf)
+        RunSender()
+        Assert.Contains(LAUNCH_Web_Sender.My.Resources.IDS_BADLICENSE & " (" & job & ")", ReadLog(m_Folder))
+        Assert.False(File.Exists(m_Folder & "Prepare.lch"))
+        Assert.False(File.Exists(m_Folder & "job6.zip"))
+    End Sub
+
+    <Fact>
+    Public Sub TestMode_Ftp_SendsTheTestFile()
+        ' BuildTestQ's user and password (stored with rot13), on this machine's port.
+        Using server As New FtpServer("testuser", DeCrypt("PASSWORD_PLACEHOLDER"))
+            BuildTestJob("FTPHost=127.0.0.1", "FTPPort=" & server.Port)
+            RunSender()
+            Assert.Equal(File.ReadAllBytes(m_Folder & "0000.tst"), File.ReadAllBytes(Path.Combine(server.Root, "pub/incoming/0000.tst")))
+            Assert.False(File.Exists(m_Folder & "0000.txt"))
+            Assert.False(File.Exists(m_Folder & "TestX.lch"))
+            Assert.Contains("http://www.printjobs.example/TestSucceeded.asp", ReadBrowserLog())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TestMode_Http_SendsTheTestFile()
+        File.AppendAllText(m_Folder & "LAUNCH! Web.ini", "TransferMode=1" & vbLf)
+        Dim port As Integer = FtpServer.FreePort()
+        Dim page As New UploadPage.UploadPage(port, m_Folder & "portal", "/JobUpload.asp", "Helper", DeCrypt("PASSWORD_PLACEHOLDER"))
+        page.Start()
+        Try
+            BuildTestJob("ServerHost=127.0.0.1", "ServerSSL=N", "Port=" & port)
+            RunSender()
+            Assert.Equal(File.ReadAllBytes(m_Folder & "0000.tst"), File.ReadAllBytes(m_Folder & "portal/0000.tst"))
+            Assert.Contains("File1_SubmitTime=", File.ReadAllText(m_Folder & "portal/form.txt"))
+            Assert.False(File.Exists(m_Folder & "0000.txt"))
+            Assert.Contains("http://www.printjobs.example/TestSucceeded.asp", ReadBrowserLog())
+        Finally
+            page.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NotEnoughStorage_AsksAndNoDropsTheJob()
+        Using server As New FtpServer("testuser", DeCrypt("PASSWORD_PLACEHOLDER"))
+            BuildTestJob("FTPHost=127.0.0.1", "FTPPort=" & server.Port, "AvailableStorageBytes=1")
+            RunSender()
+            Assert.True(m_Watcher.Saw(String.Format(LAUNCH_Web_Sender.My.Resources.IDS_NOFILESSPACE, "0000.tst")))
+            Assert.False(File.Exists(m_Folder & "0000.txt"))
+            Assert.False(File.Exists(Path.Combine(server.Root, "pub/incoming/0000.tst")))
+        End Using
     End Sub
 
 End Class

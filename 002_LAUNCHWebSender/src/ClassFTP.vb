@@ -1126,17 +1126,9 @@ ERR_LUSERFUSER:
 
             m_DataSocket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
 
-            Dim localAddress As IPAddress = Nothing
-            ' Uses the first IPv4 address registered for this machine's host name as the address
-            ' sent in PORT.
-            Dim hostEntry As IPHostEntry = Dns.GetHostEntry(Dns.GetHostName())
-            Dim x As Integer
-            For x = 0 To hostEntry.AddressList.Length() - 1
-                If hostEntry.AddressList(x).AddressFamily = Sockets.AddressFamily.InterNetwork Then
-                    localAddress = hostEntry.AddressList(x)
-                    Exit For
-                End If
-            Next
+            ' PORT names this end's address on the control connection, which the server can reach;
+            ' the first address of the host name may be one that it refuses as foreign.
+            Dim localAddress As IPAddress = CType(m_objClientSocket.LocalEndPoint, IPEndPoint).Address
 
             If IsNothing(localAddress) Then
                 RaiseEvent ProtocolLog("Unable to find an IPv4 address on this machine.", 0, False)

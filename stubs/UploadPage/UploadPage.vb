@@ -55,14 +55,15 @@ Public Class UploadPage
             Exit Sub
         End Try
         Try
+            ' The whole request is read first, whatever the answer.
+            Dim body As New MemoryStream
+            ctx.Request.InputStream.CopyTo(body)
             If ctx.Request.Url.AbsolutePath <> m_strPage Then
                 ctx.Response.StatusCode = 404
             ElseIf m_strAuth <> "" And ctx.Request.Headers("Authorization") <> m_strAuth Then
                 ctx.Response.StatusCode = 401
                 ctx.Response.AddHeader("WWW-Authenticate", "Basic realm=""upload""")
             ElseIf ctx.Request.HttpMethod = "POST" Then
-                Dim body As New MemoryStream
-                ctx.Request.InputStream.CopyTo(body)
                 Store(body.ToArray(), ctx.Request.ContentType)
                 ctx.Response.StatusCode = 200
             ElseIf ctx.Request.HttpMethod = "GET" Or ctx.Request.HttpMethod = "HEAD" Then
