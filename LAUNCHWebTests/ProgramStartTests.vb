@@ -3,8 +3,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' The Helper run as the browser runs it, a process of its own (mono, MONO_IOMAP=all, the test's
-''' display), so that MainForm_Load takes its own command line. xdotool presses Return on each
-''' message box.
+''' display), so that MainForm_Load takes its own command line. xdotool presses Return to answer
+''' a message box.
 ''' </summary>
 <Collection("UI")>
 Public Class ProgramStartTests
@@ -19,11 +19,14 @@ Public Class ProgramStartTests
         Return System.Diagnostics.Process.Start(psi)
     End Function
 
+    ''' <summary>Presses Return, then gives the program five seconds to get there before the next press.</summary>
     Private Sub PressReturnUntil(ByVal condition As Func(Of Boolean))
-        For i As Integer = 1 To 120
-            If condition() Then Exit Sub
+        For i As Integer = 1 To 12
             System.Diagnostics.Process.Start("xdotool", "key Return").WaitForExit()
-            Thread.Sleep(500)
+            For j As Integer = 1 To 50
+                If condition() Then Exit Sub
+                Thread.Sleep(100)
+            Next
         Next
     End Sub
 
@@ -33,8 +36,10 @@ Public Class ProgramStartTests
         File.WriteAllText(m_Folder & "Prepare.lch", job & vbLf)
         Dim helper As System.Diagnostics.Process = StartHelper("")
         Try
-            PressReturnUntil(Function() ReadLog(m_Folder).Contains(LAUNCH_Web_Helper.My.Resources.IDS_CONFIGMODE) _
-                                        AndAlso Not File.Exists(m_Folder & "Prepare.lch"))
+            ' Return answers the question about unsent jobs; the Sender then drops the job, and
+            ' the Helper goes on into configuration mode.
+            PressReturnUntil(Function() Not File.Exists(m_Folder & "Prepare.lch"))
+            PumpUntil(Function() ReadLog(m_Folder).Contains(LAUNCH_Web_Helper.My.Resources.IDS_CONFIGMODE))
             Dim log As String = ReadLog(m_Folder)
             Assert.Contains(LAUNCH_Web_Helper.My.Resources.IDS_CONFIGMODE, log)
             Assert.Contains(LAUNCH_Web_Sender.My.Resources.IDS_BADLICENSE & " (" & job & ")", log)

@@ -4,21 +4,34 @@ Imports System.Net.Sockets
 Imports System.Threading
 Imports LAUNCH_Web_Sender
 
-''' <summary>Debian's pyftpdlib on 127.0.0.1 and a free port, with one user and a writable folder.</summary>
-Public Class FtpServer
+''' <summary>A server the tests start as a process of its own on 127.0.0.1 and a free port.</summary>
+Public Class ServerProcess
     Implements IDisposable
 
     Public ReadOnly Port As Integer = FreePort()
-    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "launchweb-ftp-" & Guid.NewGuid().ToString("N"))
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "launchweb-srv-" & Guid.NewGuid().ToString("N"))
     Private m_Process As System.Diagnostics.Process
 
-    Public Sub New(ByVal user As String, ByVal password As String)
+    ''' <summary>Debian's pyftpdlib with one user and a writable folder that holds pub/incoming.</summary>
+    Public Shared Function Ftp(ByVal user As String, ByVal password As String) As ServerProcess
+        Return New ServerProcess("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u """ & user & """ -P """ & password & """")
+    End Function
+
+    ''' <summary>The upload page stand-in, as the README starts it.</summary>
+    Public Shared Function UploadPage(ByVal page As String, ByVal user As String, ByVal password As String) As ServerProcess
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(ServerProcess).Assembly.Location), "UploadPage.exe")
+        Return New ServerProcess("mono", """" & exe & """ {0} ""{1}"" " & page & " " & user & " " & password)
+    End Function
+
+    Private Sub New(ByVal program As String, ByVal arguments As String)
         Directory.CreateDirectory(Path.Combine(Root, "pub/incoming"))
-        Dim psi As New ProcessStartInfo("/usr/bin/python3", String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u ""{2}"" -P ""{3}""", Port, Root, user, password))
+        Dim psi As New ProcessStartInfo(program, String.Format(arguments, Port, Root))
         psi.UseShellExecute = False
         psi.RedirectStandardError = True
+        psi.RedirectStandardOutput = True
         m_Process = System.Diagnostics.Process.Start(psi)
         m_Process.BeginErrorReadLine()
+        m_Process.BeginOutputReadLine()
         For i As Integer = 1 To 100
             Try
                 Using c As New TcpClient("127.0.0.1", Port)
@@ -30,9 +43,9 @@ Public Class FtpServer
         Next
     End Sub
 
-    ''' <summary>A free port below 32768: the Sender keeps the HTTP port in a Short.</summary>
     Private Shared r As New Random()
 
+    ''' <summary>A free port below 32768: the Sender keeps the HTTP port in a Short.</summary>
     Public Shared Function FreePort() As Integer
         While True
             Dim l As New TcpListener(IPAddress.Loopback, r.Next(20000, 32000))
@@ -97,7 +110,7 @@ Public Class SenderPartsTests
 
     <Fact>
     Public Sub Ftp_PassiveAndActiveUploadsArriveByteForByte()
-        Using server As New FtpServer("joe", "pw1")
+        Using server As ServerProcess = ServerProcess.Ftp("joe", "pw1")
             For Each passive As Boolean In New Boolean() {True, False}
                 Dim ev As New TransferEvents
                 Dim f As String = Payload(If(passive, "pasv.zip", "port.zip"), 20000)
@@ -117,7 +130,7 @@ Public Class SenderPartsTests
 
     <Fact>
     Public Sub Ftp_WrongPasswordOrMissingFolderFails()
-        Using server As New FtpServer("joe", "pw1")
+        Using server As ServerProcess = ServerProcess.Ftp("joe", "pw1")
             Dim ev As New TransferEvents
             ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "wrong", "", "", "/pub/incoming", True, FirewallType.ftNone)
             ev.Ftp.onLogon()
@@ -229,11 +242,9 @@ Public Class SenderPartsTests
 
     <Fact>
     Public Sub Http_UploadArrivesByteForByteWithItsSubmitTime()
-        Dim port As Integer = FtpServer.FreePort()
-        Dim store As String = m_Folder & "portal"
-        Dim page As New UploadPage.UploadPage(port, store, "/JobUpload.asp", "Helper", "pw2")
-        page.Start()
-        Try
+        Using page As ServerProcess = ServerProcess.UploadPage("/JobUpload.asp", "Helper", "pw2")
+            Dim port As Integer = page.Port
+            Dim store As String = page.Root
             Dim ev As New TransferEvents
             ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", port, "Helper", "pw2")
             ev.Http.TestConnection()
@@ -252,24 +263,20 @@ Public Class SenderPartsTests
             Assert.True(ev.Progress > 1)
             Assert.Equal(File.ReadAllBytes(f), File.ReadAllBytes(Path.Combine(store, "job4.zip")))
             Assert.Equal("File1_SubmitTime=12/15/2026 10:00:00", File.ReadAllText(Path.Combine(store, "form.txt")).Trim())
-        Finally
-            page.Stop()
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub Http_WrongPasswordNoServerOrUnknownPageFails()
-        Dim port As Integer = FtpServer.FreePort()
-        Dim page As New UploadPage.UploadPage(port, m_Folder & "portal", "/JobUpload.asp", "Helper", "pw2")
-        page.Start()
-        Try
+        Using page As ServerProcess = ServerProcess.UploadPage("/JobUpload.asp", "Helper", "pw2")
+            Dim port As Integer = page.Port
             Dim ev As New TransferEvents
             ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", port, "Helper", "wrong")
             ev.Http.TestConnection()
             Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
 
             ev = New TransferEvents
-            ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", FtpServer.FreePort(), "Helper", "pw2")
+            ev.Http.Initialize(FirewallType.ftNone, "127.0.0.1/JobUpload.asp", "N", ServerProcess.FreePort(), "Helper", "pw2")
             ev.Http.TestConnection()
             Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
 
@@ -282,9 +289,7 @@ Public Class SenderPartsTests
             ev.Http.OnTransfer(item)
             Assert.Equal(AppMode.modeTransferFail, ev.LastMode)
             Assert.Equal(1, ev.TimerStarts)
-        Finally
-            page.Stop()
-        End Try
+        End Using
     End Sub
 
 End Class
@@ -303,6 +308,9 @@ Public Class SenderFlowTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_Watcher.Dispose()
+        ' Its X window goes too: the Helper looks for the Sender by that window's title.
+        m_Form.Dispose()
+        Application.DoEvents()
     End Sub
 
     ''' <summary>Shows the Sender and pumps its messages until it has closed itself.</summary>
@@ -342,7 +350,7 @@ Public Class SenderFlowTests
     <Fact>
     Public Sub TestMode_Ftp_SendsTheTestFile()
         ' BuildTestQ's user and password (stored with rot13), on this machine's port.
-        Using server As New FtpServer("testuser", DeCrypt("PASSWORD_PLACEHOLDER"))
+        Using server As ServerProcess = ServerProcess.Ftp("testuser", DeCrypt("PASSWORD_PLACEHOLDER"))
             BuildTestJob("FTPHost=127.0.0.1", "FTPPort=" & server.Port)
             RunSender()
             Assert.Equal(File.ReadAllBytes(m_Folder & "0000.tst"), File.ReadAllBytes(Path.Combine(server.Root, "pub/incoming/0000.tst")))
@@ -355,24 +363,20 @@ Public Class SenderFlowTests
     <Fact>
     Public Sub TestMode_Http_SendsTheTestFile()
         File.AppendAllText(m_Folder & "LAUNCH! Web.ini", "TransferMode=1" & vbLf)
-        Dim port As Integer = FtpServer.FreePort()
-        Dim page As New UploadPage.UploadPage(port, m_Folder & "portal", "/JobUpload.asp", "Helper", DeCrypt("PASSWORD_PLACEHOLDER"))
-        page.Start()
-        Try
+        Using page As ServerProcess = ServerProcess.UploadPage("/JobUpload.asp", "Helper", DeCrypt("PASSWORD_PLACEHOLDER"))
+            Dim port As Integer = page.Port
             BuildTestJob("ServerHost=127.0.0.1", "ServerSSL=N", "Port=" & port)
             RunSender()
-            Assert.Equal(File.ReadAllBytes(m_Folder & "0000.tst"), File.ReadAllBytes(m_Folder & "portal/0000.tst"))
-            Assert.Contains("File1_SubmitTime=", File.ReadAllText(m_Folder & "portal/form.txt"))
+            Assert.Equal(File.ReadAllBytes(m_Folder & "0000.tst"), File.ReadAllBytes(Path.Combine(page.Root, "0000.tst")))
+            Assert.Contains("File1_SubmitTime=", File.ReadAllText(Path.Combine(page.Root, "form.txt")))
             Assert.False(File.Exists(m_Folder & "0000.txt"))
             Assert.Contains("http://www.printjobs.example/TestSucceeded.asp", ReadBrowserLog())
-        Finally
-            page.Stop()
-        End Try
+        End Using
     End Sub
 
     <Fact>
     Public Sub NotEnoughStorage_AsksAndNoDropsTheJob()
-        Using server As New FtpServer("testuser", DeCrypt("PASSWORD_PLACEHOLDER"))
+        Using server As ServerProcess = ServerProcess.Ftp("testuser", DeCrypt("PASSWORD_PLACEHOLDER"))
             BuildTestJob("FTPHost=127.0.0.1", "FTPPort=" & server.Port, "AvailableStorageBytes=1")
             RunSender()
             Assert.True(m_Watcher.Saw(String.Format(LAUNCH_Web_Sender.My.Resources.IDS_NOFILESSPACE, "0000.tst")))

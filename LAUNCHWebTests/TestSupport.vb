@@ -11,6 +11,9 @@ Public Module TestSupport
     Public ReadOnly BrowserLog As String = Path.Combine(Path.GetTempPath(), "launchweb-browser.log")
 
     Sub New()
+        ' The Sender asks its questions from the timer's pool threads; the form context a message
+        ' box installs there would outlive the test and catch Mono's HttpWebRequest continuations.
+        WindowsFormsSynchronizationContext.AutoInstall = False
         Dim binDir As String = Path.Combine(Path.GetTempPath(), "launchweb-bin")
         Directory.CreateDirectory(binDir)
         File.WriteAllText(Path.Combine(binDir, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$@"" >> '" & BrowserLog & "'" & vbLf)
