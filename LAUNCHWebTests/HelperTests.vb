@@ -84,17 +84,43 @@ Public Class HelperTests
             Assert.Equal(word, w.m_strDoCmd)
         Next
         Assert.True(g_bConfigOnly)
+        GetCmd(WriteJob(m_Folder, "cmd.lch", "Command1=CheckVersion"))
+        Assert.True(m_Watcher.Saw("AboutHelper"))
+        Assert.False(w.Visible)
     End Sub
 
     <Fact>
-    Public Sub UrlArgument_OpensOnlyWebAddresses()
-        StartHelper()
+    Public Sub WebAddresses_ReachTheBrowserOthersAreOnlyLogged()
+        Dim w As MainWindow = StartHelper()
+        w.LAUNCHToolStripMenuItem.PerformClick()
+        Assert.Contains(LAUNCH_Web_Helper.My.Resources.IDS_HELP_URL & "?OSType=WIN&SWVersion=", ReadBrowserLog())
+        File.Delete(BrowserLog)
+        GetCmd(WriteJob(m_Folder, "open.lch", "Command1=OpenURL", "OpenURL=https://www.jobportal.example/job.asp?id=7"))
+        Assert.Contains("https://www.jobportal.example/job.asp?id=7", ReadBrowserLog())
+        File.Delete(BrowserLog)
         GetCmd("-url http://www.jobportal.example/status.asp?job=1")
         Assert.Contains("http://www.jobportal.example/status.asp?job=1", ReadBrowserLog())
         File.Delete(BrowserLog)
         GetCmd("-url file:///etc/passwd")
         Assert.Contains("Not a web address: file:///etc/passwd", ReadLog(m_Folder))
         Assert.False(File.Exists(BrowserLog))
+    End Sub
+
+    <Fact>
+    Public Sub ToolsMenu_ClearsTheQueuesAndTheLog()
+        Dim w As MainWindow = StartHelper()
+        m_Watcher.Dispose()
+        m_Watcher = New DialogWatcher(DialogResult.Yes)
+        Dim job As String = WriteJob(m_Folder, "job8.txt", "FilePrefix=job8")
+        File.WriteAllText(m_Folder & "job8.zip", "z")
+        File.WriteAllText(m_Folder & "Transfer.lch", job & vbLf)
+        w.ClearToolStripMenuItem.PerformClick()
+        Assert.True(m_Watcher.Saw(LAUNCH_Web_Helper.My.Resources.IDS_CLEARQ))
+        Assert.False(File.Exists(m_Folder & "Transfer.lch"))
+        Assert.False(File.Exists(job))
+        Assert.False(File.Exists(m_Folder & "job8.zip"))
+        w.ClearLogToolStripMenuItem.PerformClick()
+        Assert.Equal(vbCrLf & Environment.NewLine, ReadLog(m_Folder))
     End Sub
 
     <Fact>

@@ -63,7 +63,8 @@ Public Module TestSupport
 End Module
 
 ''' <summary>
-''' Answers every message box that opens while it runs (on any thread) and keeps its text.
+''' Answers every message box or other dialog that opens while it runs (on any thread) and keeps
+''' its type and text.
 ''' </summary>
 Public Class DialogWatcher
     Implements IDisposable
@@ -80,9 +81,9 @@ Public Class DialogWatcher
 
     Private Sub OnTick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
         For Each f As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form)())
-            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso f.Tag Is Nothing Then
+            If (f.GetType().Name = "MessageBoxForm" OrElse f.Modal) AndAlso f.Visible AndAlso f.Tag Is Nothing Then
                 f.Tag = "answered"
-                Dim text As String = ""
+                Dim text As String = f.GetType().Name & vbLf
                 For Each fi As Reflection.FieldInfo In f.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
                     If fi.FieldType Is GetType(String) Then text &= CStr(fi.GetValue(f)) & vbLf
                 Next
