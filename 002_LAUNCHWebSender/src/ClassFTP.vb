@@ -1130,13 +1130,6 @@ ERR_LUSERFUSER:
             ' the first address of the host name may be one that it refuses as foreign.
             Dim localAddress As IPAddress = CType(m_objClientSocket.LocalEndPoint, IPEndPoint).Address
 
-            If IsNothing(localAddress) Then
-                RaiseEvent ProtocolLog("Unable to find an IPv4 address on this machine.", 0, False)
-                RaiseEvent SetMode(AppMode.modeTransferFail)
-                RaiseEvent EnableTimer()
-                Return Nothing
-            End If
-
             ' get the ip endpoint value
             Dim DataEndPoint As New System.Net.IPEndPoint(localAddress, 0)
 

@@ -164,8 +164,9 @@ Public Class ClassHTTP
                     strHead = "--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & item.FieldName & _
                         """" & vbCrLf & vbCrLf & item.FieldValue & vbCrLf
                 End If
-                parts.Add(Encoding.UTF8.GetBytes(strHead))
-                lngTotal += Encoding.UTF8.GetByteCount(strHead)
+                Dim aHead() As Byte = Encoding.UTF8.GetBytes(strHead)
+                parts.Add(aHead)
+                lngTotal += aHead.Length
             Next
             Dim aTail() As Byte = Encoding.UTF8.GetBytes("--" & strBoundary & "--" & vbCrLf)
             lngTotal += aTail.Length
