@@ -150,18 +150,18 @@ Public Class SenderPartsTests
     <Fact>
     Public Sub Ftp_FirewallLoginsSendTheirCommands()
         Dim expected As New Dictionary(Of FirewallType, String)
-        expected(FirewallType.ftSite) = "USER fu|PASS fp|SITE 127.0.0.1|USER u|PASS p"
-        expected(FirewallType.ftUserAfterLogin) = "USER fu|PASS fp|USER u@127.0.0.1|PASS p"
-        expected(FirewallType.ftProxyOpen) = "OPEN fw.host|USER u|PASS p"
+        expected(FirewallType.ftSite) = "USER fu|PASS fp|SITE ftp.example|USER u|PASS p"
+        expected(FirewallType.ftUserAfterLogin) = "USER fu|PASS fp|USER u@ftp.example|PASS p"
+        expected(FirewallType.ftProxyOpen) = "OPEN ftp.example|USER u|PASS p"
         expected(FirewallType.ftTransparent) = "USER fu|PASS fp|USER u|PASS p"
-        expected(FirewallType.ftUserNoLogin) = "USER u@127.0.0.1|PASS p"
-        expected(FirewallType.ftFUserAtHost) = "USER fu@127.0.0.1|PASS fp|USER u|PASS p"
-        expected(FirewallType.ftUserAtHostFUser) = "USER u@127.0.0.1 fu|PASS p|ACCT fp"
-        expected(FirewallType.ftUserAtFUserAtHost) = "USER u@fu@127.0.0.1|PASS p@fp"
+        expected(FirewallType.ftUserNoLogin) = "USER u@ftp.example|PASS p"
+        expected(FirewallType.ftFUserAtHost) = "USER fu@ftp.example|PASS fp|USER u|PASS p"
+        expected(FirewallType.ftUserAtHostFUser) = "USER u@ftp.example fu|PASS p|ACCT fp"
+        expected(FirewallType.ftUserAtFUserAtHost) = "USER u@fu@ftp.example|PASS p@fp"
         expected(FirewallType.ftRaptor) = "USER u fu|PASS p|ACCT fp"
         For Each kv As KeyValuePair(Of FirewallType, String) In expected
             ' A scripted control connection: 220 to greet, 331 to every command, which lets each
-            ' login go through all of its steps.
+            ' login go through all of its steps. It is the firewall; the FTP host is only a name.
             Dim listener As New TcpListener(IPAddress.Loopback, 0)
             listener.Start()
             Dim commands As New List(Of String)
@@ -182,7 +182,7 @@ Public Class SenderPartsTests
             script.Start()
             Dim ev As New TransferEvents
             Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-            ev.Ftp.Initialize("fw.host", 21, "127.0.0.1", port, "u", "p", "fu", "fp", "/", True, kv.Key)
+            ev.Ftp.Initialize("127.0.0.1", port, "ftp.example", 21, "u", "p", "fu", "fp", "/", True, kv.Key)
             ev.Ftp.onLogon()
             ev.Ftp.CloseConnection()
             script.Join(5000)
@@ -357,6 +357,21 @@ Public Class SenderFlowTests
             Assert.False(File.Exists(m_Folder & "0000.txt"))
             Assert.False(File.Exists(m_Folder & "TestX.lch"))
             Assert.Contains("http://www.printjobs.example/TestSucceeded.asp", ReadBrowserLog())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TestMode_FtpThroughFirewall_SendsTheTestFileToTheFirewall()
+        ' [Firewall Info] as the Firewall dialog writes it; a pyftpdlib whose user is user@host
+        ' stands in for a "USER with no logon" firewall. The job's FTP host is never looked up.
+        Using firewall As ServerProcess = ServerProcess.Ftp("testuser@ftp.printjobs.example", DeCrypt("PASSWORD_PLACEHOLDER"))
+            File.AppendAllText(m_Folder & "LAUNCH! Web.ini", "DataSocketMode=PASV" & vbLf & "[Firewall Info]" & vbLf & "FirewallInUse=1" & vbLf & _
+                               "FirewallType=" & CInt(FirewallType.ftUserNoLogin) & vbLf & "FTPHost=127.0.0.1" & vbLf & "FTPPort=" & firewall.Port & vbLf & _
+                               "FTPUserID=" & vbLf & "FTPPassword=" & vbLf)
+            BuildTestJob()
+            RunSender()
+            Assert.Equal(File.ReadAllBytes(m_Folder & "0000.tst"), File.ReadAllBytes(Path.Combine(firewall.Root, "pub/incoming/0000.tst")))
+            Assert.False(File.Exists(m_Folder & "0000.txt"))
         End Using
     End Sub
 

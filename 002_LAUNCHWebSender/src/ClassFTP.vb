@@ -141,7 +141,7 @@ Public Class ClassFTP
         m_objClientSocket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
 
         ' connect to the remote host
-        Dim ep As System.Net.IPEndPoint = New System.Net.IPEndPoint(System.Net.Dns.GetHostEntry(m_ftp_host).AddressList(0), m_ftp_port)
+        Dim ep As System.Net.IPEndPoint = New System.Net.IPEndPoint(System.Net.Dns.GetHostEntry(m_firewall_host).AddressList(0), m_firewall_port)
 
         RaiseEvent FTPDisplayInit(My.Resources.IDS_CONNECTING, -1)
         RaiseEvent ProtocolLog(My.Resources.IDS_CONNECTING + " (" + m_ftp_host + ")", 0, False)
@@ -360,8 +360,8 @@ ERR_LUSERAFTERLOGIN:
 
         On Error GoTo ERR_LPROXYOPEN
 
-        ' Asks the proxy to OPEN the firewall host, then performs a plain login.
-        SendCommand("OPEN " & m_firewall_host)
+        ' Asks the proxy to OPEN the FTP host, then performs a plain login.
+        SendCommand("OPEN " & m_ftp_host)
         If Not (m_iResponse = FTPResponse.FTP_COMPLETE) And Not (m_iResponse = FTPResponse.FTP_CONTINUE) Then
             L_ProxyOpen = False
         End If
@@ -793,7 +793,7 @@ ERR_LUSERFUSER:
                 Exit Sub
             Else
                 ' Toggle the Passive mode setting
-                RaiseEvent ProtocolLog(IIf(m_passive_mode, "PORT failed. Switching to PASV", "PASV failed. Switching to PORT").ToString, 0, False)
+                RaiseEvent ProtocolLog(IIf(m_passive_mode, "PASV failed. Switching to PORT", "PORT failed. Switching to PASV").ToString, 0, False)
                 ' The toggled mode stays in m_passive_mode, so later transfers start in the mode
                 ' that was tried last.
                 m_passive_mode = Not m_passive_mode
