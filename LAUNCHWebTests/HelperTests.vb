@@ -56,6 +56,13 @@ Public Class HelperTests
         Dim w As MainWindow = StartHelper()
         Dim job As String = WriteJob(Path.GetTempPath(), "wrong.lch", "Command1=SendJob", "FilePrefix=job1", _
             "LicField1=Company", "Company=ACME", "LicKey=0123456789ABCDEF0123456789ABCDEF", "File1=/etc/hostname")
+        ' Another program holds the job's copy in the data folder: the job is neither checked nor listed.
+        Using hold As New FileStream(m_Folder & "job1.txt", FileMode.Create, FileAccess.Write, FileShare.None)
+            GetCmd("""" & job & """")
+        End Using
+        Assert.True(m_Watcher.Saw(job))
+        Assert.False(m_Watcher.Saw(LAUNCH_Web_Helper.My.Resources.IDS_BADLICENSE))
+        Assert.False(w.Visible)
         GetCmd("""" & job & """")
         Assert.True(m_Watcher.Saw(LAUNCH_Web_Helper.My.Resources.IDS_BADLICENSE))
         Assert.False(w.Visible)
@@ -104,6 +111,9 @@ Public Class HelperTests
         GetCmd("-url file:///etc/passwd")
         Assert.Contains("Not a web address: file:///etc/passwd", ReadLog(m_Folder))
         Assert.False(File.Exists(BrowserLog))
+        GetCmd(WriteJob(m_Folder, "reg.lch", "Command1=RegisterURL", "OpenURL=--new-window"))
+        Assert.Contains("Not a web address: --new-window", ReadLog(m_Folder))
+        Assert.False(m_Watcher.Saw(LAUNCH_Web_Helper.My.Resources.IDS_REGISTER_ALL_PROMPT))
     End Sub
 
     <Fact>

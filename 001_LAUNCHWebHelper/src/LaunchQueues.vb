@@ -217,7 +217,8 @@ Public Class LaunchQueues
                 If coll.Count < 1 Then
                     Kill(m_app_data_folder & m_queue_file)
                 Else
-                    fs = New FileStream(m_app_data_folder & m_queue_file, FileMode.Create, FileAccess.Write)
+                    ' The rest goes to a new file that replaces the queue only once it is whole.
+                    fs = New FileStream(m_app_data_folder & m_queue_file & ".tmp", FileMode.Create, FileAccess.Write)
                     sw = New StreamWriter(fs)
                     Dim strJob2 As String
                     For Each strJob2 In coll
@@ -227,12 +228,19 @@ Public Class LaunchQueues
                     sw = Nothing
                     fs.Close()
                     fs = Nothing
+                    File.Replace(m_app_data_folder & m_queue_file & ".tmp", m_app_data_folder & m_queue_file, Nothing)
                 End If
 
             End If
 
         Catch x As Exception
-
+            ' The job stays queued, so it is not returned as removed.
+            strJob = ""
+            If Not sr Is Nothing Then sr.Close()
+            Try
+                If Not fs Is Nothing Then fs.Close()
+            Catch
+            End Try
         End Try
 
         Return strJob
@@ -249,7 +257,7 @@ Public Class LaunchQueues
 
         On Error Resume Next
         m_Test_File = m_app_data_folder & "0000.tst"
-        fs = New FileStream(m_Test_File, FileMode.OpenOrCreate, FileAccess.Write)
+        fs = New FileStream(m_Test_File, FileMode.Create, FileAccess.Write)
         sw = New StreamWriter(fs)
         sw.WriteLine("Test data for the LAUNCH! Web Helper")
         sw.Close()
@@ -257,7 +265,7 @@ Public Class LaunchQueues
         fs.Close()
         fs = Nothing
 
-        fs = New FileStream(m_app_data_folder & "0000.txt", FileMode.OpenOrCreate, FileAccess.Write)
+        fs = New FileStream(m_app_data_folder & "0000.txt", FileMode.Create, FileAccess.Write)
         sw = New StreamWriter(fs)
 
         sw.WriteLine("[Mime Type]")
@@ -287,7 +295,7 @@ Public Class LaunchQueues
         fs.Close()
         fs = Nothing
 
-        fs = New FileStream(m_app_data_folder & m_queue_file, FileMode.OpenOrCreate, FileAccess.Write)
+        fs = New FileStream(m_app_data_folder & m_queue_file, FileMode.Create, FileAccess.Write)
         sw = New StreamWriter(fs)
         sw.WriteLine(m_app_data_folder & "0000.txt")
         sw.Close()

@@ -15,6 +15,8 @@ Public Class MainWindow
 
     Private Declare Auto Function GetSystemMetrics Lib "user32.dll" (ByVal smIndex As Integer) As Integer
 
+    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     Private Const SHGFI_ICON As Integer = &H100
     Private Const SHGFI_SMALLICON As Integer = &H1
     Private Const SHGFI_LARGEICON = &H0
@@ -330,6 +332,8 @@ Public Class MainWindow
         icoFile = System.Drawing.Icon.FromHandle(file.hIcon)
         '--- Add that icon to the imagelist 
         imlLaunchPad.Images.Add(icoFile)
+        '--- The imagelist keeps its own copy, so the shell's icon handle is freed 
+        DestroyIcon(file.hIcon)
         Dim launchItem As ListViewItem
         '--- Add a new item to the list and assign the icon index 
         '--- from the imagelist 

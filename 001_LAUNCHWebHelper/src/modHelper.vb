@@ -159,7 +159,11 @@ Module modHelper
                     strTmp = Mid(inCmdFile, InStr(intPos, inCmdFile, " ", CompareMethod.Text) + 1)
                     If strTmp <> "" Then
 
-                        RegisterHelper(strTmp)
+                        If IsWebAddress(strTmp) Then
+                            RegisterHelper(New Uri(strTmp.Trim()).AbsoluteUri)
+                        Else
+                            WriteLog(LOG_FILE, "Not a web address: " & strTmp)
+                        End If
 
                     End If
 
@@ -217,7 +221,12 @@ Module modHelper
             strTmp = iniCmd.GetString("LAUNCH", "OpenURL", "")
             If strTmp <> "" Then
 
-                RegisterHelper(strTmp)
+                ' The browsers get only a web address, escaped so that it stays one argument.
+                If IsWebAddress(strTmp) Then
+                    RegisterHelper(New Uri(strTmp.Trim()).AbsoluteUri)
+                Else
+                    WriteLog(LOG_FILE, "Not a web address: " & strTmp)
+                End If
 
             End If
 
@@ -283,14 +292,23 @@ Module modHelper
 
         strPrefix = iniCmd.GetString("LAUNCH", "FilePrefix", "")
         If strPrefix = "" Then
-            WriteLog("Using " & inCmdFile & ":" & vbCrLf & LOG_FILE, inCmdFile & " [LAUNCH] FilePrefix = ''" & vbCrLf & "Exiting")
+            WriteLog(LOG_FILE, "Using " & inCmdFile & ":" & vbCrLf & inCmdFile & " [LAUNCH] FilePrefix = ''" & vbCrLf & "Exiting")
             Exit Sub
         Else
             g_strDocumentFile = strPrefix & ".txt"
         End If
 
         If UCase(inCmdFile) <> UCase(APP_DATA_FOLDER & g_strDocumentFile) Then
+            Err.Clear()
             FileCopy(inCmdFile, APP_DATA_FOLDER & g_strDocumentFile)
+            ' A job that can't be copied into the data folder is neither checked nor listed.
+            If Err.Number <> 0 Then
+                strTmp = inCmdFile & vbCrLf & Err.Description
+                WriteLog(LOG_FILE, "GetCmd()  " & Err.Description & " (" & Err.Number.ToString & ")")
+                MessageBox.Show(strTmp, MY_HELPER_APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MainWindow.Close()
+                Exit Sub
+            End If
         End If
 
         'verify license

@@ -1,7 +1,7 @@
 /* Stand-in for the Windows DLL functions that the two programs call (kernel32's INI functions,
- * user32's GetSystemMetrics and FindWindow, shell32's SHGetFileInfo and FindExecutable), for Mono
- * on Linux. Mono's dllmap (stubs/App.config) sends kernel32.dll, user32.dll and shell32.dll here;
- * strings arrive as UTF-8 char*, so the A names are exported. */
+ * user32's GetSystemMetrics, FindWindow and DestroyIcon, shell32's SHGetFileInfo and
+ * FindExecutable), for Mono on Linux. Mono's dllmap (stubs/App.config) sends kernel32.dll,
+ * user32.dll and shell32.dll here; strings arrive as UTF-8 char*, so the A names are exported. */
 #include <ctype.h>
 #include <dlfcn.h>
 #include <stdio.h>
@@ -282,6 +282,17 @@ size_t SHGetFileInfoA(const char *path, unsigned int attributes, SHFILEINFOA *in
     }
     if (flags & SHGFI_ICON) info->hIcon = blank_icon();
     return 1;
+}
+
+/* user32's DestroyIcon: frees a bitmap that SHGetFileInfoA made. */
+int DestroyIcon(void *icon)
+{
+    typedef int (*dispose_fn)(void *);
+    void *lib = dlopen("libgdiplus.so.0", RTLD_LAZY);
+    dispose_fn dispose = lib ? (dispose_fn)dlsym(lib, "GdipDisposeImage") : NULL;
+    int ok = icon && dispose && dispose(icon) == 0;
+    if (lib) dlclose(lib);
+    return ok;
 }
 
 /* The program that opens web pages here: xdg-open from the PATH. */
