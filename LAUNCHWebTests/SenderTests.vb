@@ -12,9 +12,9 @@ Public Class ServerProcess
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "launchweb-srv-" & Guid.NewGuid().ToString("N"))
     Private m_Process As System.Diagnostics.Process
 
-    ''' <summary>Debian's pyftpdlib with one user and a writable folder that holds pub/incoming.</summary>
-    Public Shared Function Ftp(ByVal user As String, ByVal password As String) As ServerProcess
-        Return New ServerProcess("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p {0} -w -d ""{1}"" -u """ & user & """ -P """ & password & """")
+    ''' <summary>Debian's pyftpdlib with one user and a folder that holds pub/incoming, writable unless asked.</summary>
+    Public Shared Function Ftp(ByVal user As String, ByVal password As String, Optional ByVal writable As Boolean = True) As ServerProcess
+        Return New ServerProcess("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p {0} " & If(writable, "-w ", "") & "-d ""{1}"" -u """ & user & """ -P """ & password & """")
     End Function
 
     ''' <summary>The upload page stand-in, as the README starts it.</summary>
@@ -93,6 +93,40 @@ Public Class TransferEvents
     End Property
 End Class
 
+''' <summary>
+''' A scripted FTP control connection on 127.0.0.1: it greets with 220, hands each command to
+''' answer with the writer for the reply, and says 221 to QUIT.
+''' </summary>
+Public Class ScriptedFtp
+    Public ReadOnly Port As Integer
+    Private m_Listener As New TcpListener(IPAddress.Loopback, 0)
+    Private m_Script As Thread
+
+    Public Sub New(ByVal answer As Action(Of String, StreamWriter))
+        m_Listener.Start()
+        Port = CType(m_Listener.LocalEndpoint, IPEndPoint).Port
+        m_Script = New Thread(Sub()
+                                  Using c As TcpClient = m_Listener.AcceptTcpClient(), s As NetworkStream = c.GetStream()
+                                      Dim r As New StreamReader(s)
+                                      Dim w As New StreamWriter(s) With {.AutoFlush = True, .NewLine = vbCrLf}
+                                      w.WriteLine("220 ready")
+                                      Dim line As String = r.ReadLine()
+                                      While line IsNot Nothing AndAlso line <> "QUIT"
+                                          answer(line, w)
+                                          line = r.ReadLine()
+                                      End While
+                                      w.WriteLine("221 bye")
+                                  End Using
+                              End Sub)
+        m_Script.Start()
+    End Sub
+
+    Public Sub Finish()
+        m_Script.Join(5000)
+        m_Listener.Stop()
+    End Sub
+End Class
+
 ''' <summary>The Sender's transfer classes, zip step and queues, each as MainWindow calls it.</summary>
 <Collection("UI")>
 Public Class SenderPartsTests
@@ -117,7 +151,10 @@ Public Class SenderPartsTests
                 ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/pub/incoming", passive, FirewallType.ftNone)
                 ev.Ftp.onLogon()
                 Assert.Equal(AppMode.modeLoginSuccess, ev.LastMode)
-                ev.Ftp.onTransfer(f)
+                ' Another program reads the file while it is sent.
+                Using hold As FileStream = File.OpenRead(f)
+                    ev.Ftp.onTransfer(f)
+                End Using
                 ev.Ftp.CloseConnection()
                 Assert.Equal(AppMode.modeTransferSuccess, ev.LastMode)
                 Assert.Equal(2, ev.TimerStarts)
@@ -129,19 +166,55 @@ Public Class SenderPartsTests
     End Sub
 
     <Fact>
-    Public Sub Ftp_WrongPasswordOrMissingFolderFails()
+    Public Sub Ftp_WrongPasswordUnknownHostMissingFolderOrFileOrRefusedStoreFails()
         Using server As ServerProcess = ServerProcess.Ftp("joe", "pw1")
+            ' The same transfer object logs in once more, after a login that succeeded.
             Dim ev As New TransferEvents
+            ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/pub/incoming", True, FirewallType.ftNone)
+            ev.Ftp.onLogon()
+            ev.Ftp.CloseConnection()
             ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "wrong", "", "", "/pub/incoming", True, FirewallType.ftNone)
             ev.Ftp.onLogon()
             Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
+            Assert.Equal(2, ev.TimerStarts)
+
+            ev = New TransferEvents
+            ev.Ftp.Initialize("no-such-host.invalid", 21, "no-such-host.invalid", 21, "joe", "pw1", "", "", "/pub/incoming", True, FirewallType.ftNone)
+            ev.Ftp.onLogon()
+            Assert.Equal(AppMode.modeLoginFail, ev.LastMode)
             Assert.Equal(1, ev.TimerStarts)
+
+            ev = New TransferEvents
+            ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/pub/incoming", True, FirewallType.ftNone)
+            ev.Ftp.onLogon()
+            ev.Ftp.onTransfer(m_Folder & "gone.zip")
+            ev.Ftp.CloseConnection()
+            Assert.Equal(AppMode.modeTransferFail, ev.LastMode)
+            Assert.False(File.Exists(Path.Combine(server.Root, "pub/incoming/gone.zip")))
 
             ev = New TransferEvents
             ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/no/such/folder", True, FirewallType.ftNone)
             ev.Ftp.onLogon()
             ev.Ftp.onTransfer(Payload("x.zip", 10))
             ev.Ftp.CloseConnection()
+            Assert.Equal(AppMode.modeTransferFail, ev.LastMode)
+            Assert.Equal(2, ev.TimerStarts)
+        End Using
+
+        ' A server that refuses the STOR once the passive data connection is open.
+        Using server As ServerProcess = ServerProcess.Ftp("joe", "pw1", writable:=False)
+            Dim ev As New TransferEvents
+            ev.Ftp.Initialize("127.0.0.1", server.Port, "127.0.0.1", server.Port, "joe", "pw1", "", "", "/pub/incoming", True, FirewallType.ftNone)
+            ev.Ftp.onLogon()
+            Dim f As String = Payload("y.zip", 10)
+            Dim upload As New Thread(Sub()
+                                         Try
+                                             ev.Ftp.onTransfer(f)
+                                         Catch
+                                         End Try
+                                     End Sub)
+            upload.Start()
+            Assert.True(upload.Join(20000))
             Assert.Equal(AppMode.modeTransferFail, ev.LastMode)
             Assert.Equal(2, ev.TimerStarts)
         End Using
@@ -160,36 +233,66 @@ Public Class SenderPartsTests
         expected(FirewallType.ftUserAtFUserAtHost) = "USER u@fu@ftp.example|PASS p@fp"
         expected(FirewallType.ftRaptor) = "USER u fu|PASS p|ACCT fp"
         For Each kv As KeyValuePair(Of FirewallType, String) In expected
-            ' A scripted control connection: 220 to greet, 331 to every command, which lets each
+            ' A scripted control connection that answers 331 to every command, which lets each
             ' login go through all of its steps. It is the firewall; the FTP host is only a name.
-            Dim listener As New TcpListener(IPAddress.Loopback, 0)
-            listener.Start()
             Dim commands As New List(Of String)
-            Dim script As New Thread(Sub()
-                                         Using c As TcpClient = listener.AcceptTcpClient(), s As NetworkStream = c.GetStream()
-                                             Dim r As New StreamReader(s)
-                                             Dim w As New StreamWriter(s) With {.AutoFlush = True, .NewLine = vbCrLf}
-                                             w.WriteLine("220 ready")
-                                             Dim line As String = r.ReadLine()
-                                             While line IsNot Nothing AndAlso line <> "QUIT"
-                                                 commands.Add(line)
-                                                 w.WriteLine("331 go on")
-                                                 line = r.ReadLine()
-                                             End While
-                                             w.WriteLine("221 bye")
-                                         End Using
-                                     End Sub)
-            script.Start()
+            Dim script As New ScriptedFtp(Sub(line, w)
+                                              commands.Add(line)
+                                              w.WriteLine("331 go on")
+                                          End Sub)
             Dim ev As New TransferEvents
-            Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-            ev.Ftp.Initialize("127.0.0.1", port, "ftp.example", 21, "u", "p", "fu", "fp", "/", True, kv.Key)
+            ev.Ftp.Initialize("127.0.0.1", script.Port, "ftp.example", 21, "u", "p", "fu", "fp", "/", True, kv.Key)
             ev.Ftp.onLogon()
             ev.Ftp.CloseConnection()
-            script.Join(5000)
-            listener.Stop()
+            script.Finish()
             Assert.Equal(kv.Value, String.Join("|", commands))
             Assert.Equal(AppMode.modeLoginSuccess, ev.LastMode)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub Ftp_DataConnectionFailingAfterStor_IsAnsweredBeforeTheSwitch()
+        ' A scripted server whose connection to the PORT address fails after it has answered the
+        ' STOR with 150, so 425 follows; it takes a moment over PASV, and the passive retry then
+        ' gets the file.
+        Dim data As New TcpListener(IPAddress.Loopback, 0)
+        data.Start()
+        Dim received As New MemoryStream
+        Dim stores As Integer = 0
+        Dim script As New ScriptedFtp(Sub(line, w)
+                                          Select Case line.Split(" "c)(0)
+                                              Case "USER" : w.WriteLine("331 go on")
+                                              Case "CWD" : w.WriteLine("250 ok")
+                                              Case "PASV"
+                                                  Thread.Sleep(200)
+                                                  Dim p As Integer = CType(data.LocalEndpoint, IPEndPoint).Port
+                                                  w.WriteLine("227 Passive (127,0,0,1," & (p \ 256) & "," & (p Mod 256) & ")")
+                                              Case "STOR"
+                                                  w.WriteLine("150 opening")
+                                                  stores += 1
+                                                  If stores = 1 Then
+                                                      Thread.Sleep(300)
+                                                      w.WriteLine("425 no data connection")
+                                                  Else
+                                                      Using d As TcpClient = data.AcceptTcpClient()
+                                                          d.GetStream().CopyTo(received)
+                                                      End Using
+                                                      w.WriteLine("226 stored")
+                                                  End If
+                                              Case Else : w.WriteLine("200 ok")
+                                          End Select
+                                      End Sub)
+        Dim ev As New TransferEvents
+        ev.Ftp.Initialize("127.0.0.1", script.Port, "127.0.0.1", script.Port, "u", "p", "", "", "/", False, FirewallType.ftNone)
+        ev.Ftp.onLogon()
+        Dim f As String = Payload("z.zip", 3000)
+        ev.Ftp.onTransfer(f)
+        ev.Ftp.CloseConnection()
+        script.Finish()
+        data.Stop()
+        Assert.Contains("PORT failed. Switching to PASV", ev.Log)
+        Assert.Equal(AppMode.modeTransferSuccess, ev.LastMode)
+        Assert.Equal(File.ReadAllBytes(f), received.ToArray())
     End Sub
 
     <Fact>
@@ -215,6 +318,38 @@ Public Class SenderPartsTests
 
         Assert.False(Compression.Zip.CompressFiles(New String() {a, m_Folder & "gone.doc"}, m_Folder & "bad.zip", 9, "", Compression.Zip.PathType.None, True, False))
         Assert.False(File.Exists(m_Folder & "bad.zip"))
+        ' A job zipped again whose file has gone keeps the archive it had.
+        Assert.False(Compression.Zip.CompressFiles(New String() {a, m_Folder & "gone.doc"}, zip, 9, "", Compression.Zip.PathType.None, True, False))
+        Assert.True(Compression.Zip.VerifyArchive(zip, False))
+
+        Assert.True(Compression.Zip.CompressFiles(New String() {a, job}, zip, 9, "", Compression.Zip.PathType.Relative, True, False))
+        z = New ICSharpCode.SharpZipLib.Zip.ZipFile(zip)
+        Assert.NotNull(z.GetEntry("a.doc"))
+        z.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Zip_ExtractMakesFolderEntriesAndRollsBackToTheFilesThereBefore()
+        MainForm = New MainWindow
+        ' Entries as most archivers write them: a folder, then the files.
+        Dim zip As String = m_Folder & "dirs.zip"
+        Using z As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(zip))
+            For Each name As String In New String() {"sub/", "sub/b.doc", "c.doc"}
+                z.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry(name))
+                If Not name.EndsWith("/") Then z.Write(New Byte() {1, 2, 3}, 0, 3)
+            Next
+        End Using
+        Dim dest As String = m_Folder & "out"
+        Assert.True(Compression.Zip.ExtractAllEntries(zip, dest))
+        Assert.Equal(3, File.ReadAllBytes(dest & "/sub/b.doc").Length)
+        Assert.False(Compression.Zip.ExtractEntryByName(zip, dest, "none.doc"))
+
+        ' Overwriting b.doc, then failing on c.doc, where a folder stands: b.doc is as it was.
+        File.WriteAllText(dest & "/sub/b.doc", "old")
+        File.Delete(dest & "/c.doc")
+        Directory.CreateDirectory(dest & "/c.doc")
+        Assert.False(Compression.Zip.ExtractAllEntries(zip, dest, Compression.Zip.PathType.Relative, True, False))
+        Assert.Equal("old", File.ReadAllText(dest & "/sub/b.doc"))
     End Sub
 
     ''' <summary>Both parts keep a copy of LaunchQueues; the same rules hold for each.</summary>
@@ -231,7 +366,10 @@ Public Class SenderPartsTests
             Assert.Equal(2, q.Count())
             q.Shuffle()
             Assert.Equal(m_Folder & "two.txt", q.GetNextDoc())
-            Assert.Equal(m_Folder & "two.txt", q.Remove())
+            ' Another program reads the queue while the job is taken off it.
+            Using hold As FileStream = File.OpenRead(m_Folder & "Prepare.lch")
+                Assert.Equal(m_Folder & "two.txt", q.Remove())
+            End Using
             Assert.Equal(one, q.GetNextDoc())
             Assert.Equal(1, q.Clear(True))
             Assert.False(File.Exists(one))

@@ -137,19 +137,23 @@ Public Class ClassFTP
     Public Sub onLogon()
         Dim bSuccess As Boolean
 
+        ' A new logon starts logged out, so an earlier success is not reported again.
+        m_bLoggedIn = False
+
         ' create the socket instance
         m_objClientSocket = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, System.Net.Sockets.SocketType.Stream, System.Net.Sockets.ProtocolType.Tcp)
-
-        ' connect to the remote host
-        Dim ep As System.Net.IPEndPoint = New System.Net.IPEndPoint(System.Net.Dns.GetHostEntry(m_firewall_host).AddressList(0), m_firewall_port)
 
         RaiseEvent FTPDisplayInit(My.Resources.IDS_CONNECTING, -1)
         RaiseEvent ProtocolLog(My.Resources.IDS_CONNECTING + " (" + m_ftp_host + ")", 0, False)
 
         Try
-            ' A failed connect reports login failure and re-enables the timer before returning.
+            ' A host that can't be looked up, or a failed connect, reports login failure and
+            ' re-enables the timer before returning.
+            ' connect to the remote host
+            Dim ep As System.Net.IPEndPoint = New System.Net.IPEndPoint(System.Net.Dns.GetHostEntry(m_firewall_host).AddressList(0), m_firewall_port)
             m_objClientSocket.Connect(ep)
         Catch ex As Exception
+            Cleanup()
             RaiseEvent ProtocolLog(ex.Message, 0, True)
             RaiseEvent SetMode(AppMode.modeLoginFail)
             RaiseEvent EnableTimer()
@@ -198,6 +202,8 @@ Public Class ClassFTP
         If bSuccess Then
             m_bLoggedIn = True
             RaiseEvent SetMode(AppMode.modeLoginSuccess)
+        Else
+            Cleanup()
         End If
 
         RaiseEvent EnableTimer()
@@ -363,7 +369,10 @@ ERR_LUSERAFTERLOGIN:
         ' Asks the proxy to OPEN the FTP host, then performs a plain login.
         SendCommand("OPEN " & m_ftp_host)
         If Not (m_iResponse = FTPResponse.FTP_COMPLETE) And Not (m_iResponse = FTPResponse.FTP_CONTINUE) Then
+            RaiseEvent ProtocolLog(My.Resources.IDS_GENCONNERROR, 0, True)
+            RaiseEvent SetMode(AppMode.modeLoginFail)
             L_ProxyOpen = False
+            Exit Function
         End If
         If Not L_NormalLogin() Then
             L_ProxyOpen = False
@@ -736,6 +745,14 @@ ERR_LUSERFUSER:
 
         bWasPassiveTried = False
 
+        ' A missing file sends no STOR, so no empty file is left on the server.
+        If Not File.Exists(sFileName) Then
+            MessageString = m_sReply
+            RaiseEvent SetMode(AppMode.modeTransferFail)
+            RaiseEvent EnableTimer()
+            Exit Sub
+        End If
+
         ' At most two passes: one in the current mode, and one more after toggling between PASV
         ' and PORT.
         Do
@@ -756,11 +773,19 @@ ERR_LUSERFUSER:
             ' Send the command to retrieve the file
             SendCommand("STOR " & System.IO.Path.GetFileName(sFileName))
             ' 125 and 150 are preliminary replies saying the data connection is open or about to
-            ' open. Any other code marks the transfer failed, but the loop still goes on to check
-            ' the data socket.
+            ' open. Any other code marks the transfer failed. With the data connection open the
+            ' upload ends there, since no closing reply follows; otherwise the loop goes on to
+            ' check the data socket.
             If Not (m_iRetValue = 125 Or m_iRetValue = 150) Then
                 MessageString = m_sReply
                 RaiseEvent SetMode(AppMode.modeTransferFail)
+                If m_DataSocket.Connected Then
+                    m_DataSocket.Close()
+                    m_DataSocket = Nothing
+                    m_asyncAccept = Nothing
+                    RaiseEvent EnableTimer()
+                    Exit Sub
+                End If
             End If
 
 
@@ -788,6 +813,9 @@ ERR_LUSERFUSER:
                 Exit Do
             End If
 
+            ' A STOR answered 1xx still owes its final reply, which is read before the next command.
+            If m_iResponse = FTPResponse.FTP_PRELIM Then ReadReply()
+
             If bWasPassiveTried Then
                 RaiseEvent EnableTimer()
                 Exit Sub
@@ -807,7 +835,7 @@ ERR_LUSERFUSER:
         If File.Exists(sFileName) = True Then
             ' File.Exists is checked just above, because FileMode.Open throws if the file is
             ' missing.
-            fs = New FileStream(sFileName, FileMode.Open)
+            fs = New FileStream(sFileName, FileMode.Open, FileAccess.Read)
             FileSize = fs.Length
 
             ' seek to the beginning
@@ -876,6 +904,8 @@ ERR_LUSERFUSER:
 
         If bFileNotFound = True Then
             MessageString = m_sReply
+            ' The closed data connection still brings the final reply to STOR.
+            ReadReply()
             RaiseEvent SetMode(AppMode.modeTransferFail)
         Else
             ReadReply()
@@ -1175,8 +1205,9 @@ ERR_LUSERFUSER:
         '  Abstract:   Sets the Non-Passive DataSocket appropriatly when connected.
         Dim s As System.Net.Sockets.Socket = CType(ar.AsyncState, System.Net.Sockets.Socket)
         ' Runs on a thread-pool thread and swaps the listening socket reference for the accepted
-        ' data connection.
+        ' data connection, then closes the listening socket.
         m_DataSocket = s.EndAccept(ar)
+        s.Close()
     End Sub
 
     ''' <summary>

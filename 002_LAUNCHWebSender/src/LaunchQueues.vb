@@ -195,8 +195,9 @@ Public Class LaunchQueues
                 If objCollection.Count < 1 Then
                     Kill(m_app_data_folder + m_queue_file)
                 Else
+                    ' The rest goes to a new file that replaces the queue only once it is whole.
                     fsWrite = New System.IO.FileStream( _
-                                m_app_data_folder + m_queue_file, _
+                                m_app_data_folder + m_queue_file + ".tmp", _
                                 IO.FileMode.Create, IO.FileAccess.Write)
 
                     sw = New System.IO.StreamWriter(fsWrite)
@@ -206,9 +207,18 @@ Public Class LaunchQueues
                     Next
                     sw.Close() : sw = Nothing
                     fsWrite.Close() : fsWrite = Nothing
+                    File.Replace(m_app_data_folder + m_queue_file + ".tmp", m_app_data_folder + m_queue_file, Nothing)
                 End If
             End If
         Catch ex As Exception
+            ' The job stays queued, so it is not returned as removed.
+            WriteLog(LOG_FILE, "Remove()  " & ex.Message)
+            strItem = ""
+            If Not sr Is Nothing Then sr.Close()
+            Try
+                If Not fsWrite Is Nothing Then fsWrite.Close()
+            Catch
+            End Try
         End Try
         Remove = strItem
     End Function
@@ -220,7 +230,7 @@ Public Class LaunchQueues
         On Error Resume Next
 
         m_Test_File = m_app_data_folder & "0000.tst"
-        fs = New FileStream(m_Test_File, FileMode.OpenOrCreate, _
+        fs = New FileStream(m_Test_File, FileMode.Create, _
                                             FileAccess.Write)
 
         sw = New StreamWriter(fs)
@@ -231,7 +241,7 @@ Public Class LaunchQueues
         fs = Nothing
 
         '----------- create a first level file to test machine -----------------
-        fs = New FileStream(m_app_data_folder & "0000.txt", FileMode.OpenOrCreate, _
+        fs = New FileStream(m_app_data_folder & "0000.txt", FileMode.Create, _
                                             FileAccess.Write)
         sw = New StreamWriter(fs)
         sw.WriteLine("[Mime Type]")
@@ -263,7 +273,7 @@ Public Class LaunchQueues
         fs = Nothing
 
         '-------------- the Test Lch file ---------------------
-        fs = New FileStream(m_app_data_folder & m_queue_file, FileMode.OpenOrCreate, _
+        fs = New FileStream(m_app_data_folder & m_queue_file, FileMode.Create, _
                                               FileAccess.Write)
         sw = New StreamWriter(fs)
         sw.WriteLine(m_app_data_folder & "0000.txt")

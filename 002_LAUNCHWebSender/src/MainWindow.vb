@@ -158,7 +158,7 @@ Public Class MainWindow
         Dim ai As ClassIniFile
 
         Dim FirstFile As String = ""
-        Dim IsEncrypted As Boolean, IsCompressed As Boolean
+        Dim IsEncrypted As Boolean, IsCompressed As Boolean, IsZipped As Boolean
         Dim FilePrefix As String, CompressionLevel As Integer
         Dim CurrentVersion As String
         Dim EncryptionKey As String
@@ -207,12 +207,13 @@ Public Class MainWindow
         If IsCompressed Then
             If ai.GetString("LAUNCH", "EnableCompression", "Y") = "Y" Then
 
-                CompressionLevel = ai.GetString("LAUNCH", "CompressionLevel", "9")
+                s = ai.GetString("LAUNCH", "CompressionLevel", "9")
 
-                If Not IsNumeric(CompressionLevel) Then
-                    CompressionLevel = 9
+                If Not IsNumeric(s) Then
+                    s = "9"
 
                 End If
+                CompressionLevel = s
             Else
                 CompressionLevel = 0
             End If
@@ -261,7 +262,11 @@ Public Class MainWindow
 
         fileList = fileCollection.ToArray(GetType(String))
 
-        If Compression.Zip.CompressFiles(fileList, FilePrefix, CompressionLevel, DeCrypt(EncryptionKey), Compression.Zip.PathType.None, True, False) Then
+        ' Set while the job is zipped, so that a cancel then removes the prepared job.
+        m_cancel_zipping = True
+        ' An error in the call leaves IsZipped False, so Resume Next can't mark the job prepared.
+        IsZipped = Compression.Zip.CompressFiles(fileList, FilePrefix, CompressionLevel, DeCrypt(EncryptionKey), Compression.Zip.PathType.None, True, False)
+        If IsZipped Then
             g_AppMode = AppMode.modePrepareSuccess
         Else
             g_AppMode = AppMode.modePrepareFail
@@ -569,8 +574,12 @@ ptqError:
     End Sub
 
     Private Sub MainWindow_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ' A cancel while a job is zipped is a cancel of that job, not of a transfer; any other
+        ' close leaves the job alone.
         If m_cancel > 0 Then
-            m_cancel_xfering = True
+            m_cancel_xfering = Not m_cancel_zipping
+        Else
+            m_cancel_zipping = False
         End If
     End Sub
 

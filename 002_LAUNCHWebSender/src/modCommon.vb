@@ -113,7 +113,8 @@ Public Module modCommon
         Dim fs As System.IO.FileStream
         Dim sw As System.IO.StreamWriter
 
-    On Error GoTo WriteLogError
+    ' A failed write goes on to the close, which releases the file either way.
+    On Error Resume Next
 
     fs = New System.IO.FileStream( _
              LogName, System.IO.FileMode.OpenOrCreate, _

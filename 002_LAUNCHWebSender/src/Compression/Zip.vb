@@ -364,9 +364,10 @@ Namespace Compression
             Dim lockStream As FileStream
             ' Opening the final name first makes CreateNew throw at once if the archive exists.
             ' The open handle holds the name until the temp archive replaces it. Exceptions here
-            ' are not caught and reach the caller.
+            ' are not caught and reach the caller. With overwrite an existing archive is opened,
+            ' not truncated, so it stays until a new one is whole.
             If overwrite Then
-                lockStream = File.Open(archiveName, FileMode.Create)
+                lockStream = File.Open(archiveName, FileMode.OpenOrCreate)
             Else
                 lockStream = File.Open(archiveName, FileMode.CreateNew)
             End If
@@ -469,18 +470,20 @@ Namespace Compression
 
             ' Did we arrive here because we're done adding files or because something went wrong?
             Dim archiveOK As Boolean = ((pos = sourceNames.Length) AndAlso VerifyArchive(tempFile, testData))
+            ' An empty file at the name is the placeholder that the lock stream made.
+            Dim placeholder As Boolean = (lockStream.Length = 0)
             ' AndAlso skips verification when a file failed. The lock must be released before its
             ' file can be deleted.
             lockStream.Close()
-            ' Removes the placeholder from the lock stream, or with overwrite the truncated old
-            ' archive, because File.Move fails if the target exists.
-            File.Delete(archiveName)
+            ' Removes the placeholder from the lock stream, or with overwrite the old archive that
+            ' the new one replaces, because File.Move fails if the target exists.
+            If archiveOK OrElse placeholder Then File.Delete(archiveName)
             If archiveOK Then
                 File.Move(tempFile, archiveName)
                 Return True
             Else
-                ' The name was already deleted above, so a failed call leaves no file at
-                ' archiveName.
+                ' A placeholder was deleted above, so a failed call leaves at archiveName only an
+                ' archive that was there before.
                 File.Delete(tempFile)
                 Return False
             End If
@@ -534,13 +537,13 @@ Namespace Compression
             End If
 
             ' This simple algorithm assumes that the first path is the longest...
-            results = Path.GetDirectoryName(fileNames(0))
-            ' Each pass climbs one folder, then tests the other paths with a case-sensitive
-            ' StartsWith. Example: C:\a\b\f.txt and C:\a\c\g.txt give C:\a.
+            results = fileNames(0)
+            ' Each pass climbs one folder, starting from the first file's own folder, then tests
+            ' the other paths with a case-sensitive StartsWith. Example: C:\a\b\f.txt and
+            ' C:\a\c\g.txt give C:\a, and files in one folder give that folder.
             ok = False
             While Not ok
-                ' A first file directly in a drive root, or reaching the root without a match,
-                ' leaves ok False and returns String.Empty.
+                ' Reaching the root without a match leaves ok False and returns String.Empty.
                 If Path.GetPathRoot(results) = results Then
                     ' It's not possible to go any higher.
                     Exit While
@@ -698,8 +701,13 @@ Namespace Compression
 
             ' Get an array of indexes matching the entries.
             For idx = 0 To entryNames.GetUpperBound(0)
-                ' Matching ignores case, and FindEntry returns -1 for a name not present.
+                ' Matching ignores case, and FindEntry returns -1 for a name not present, which
+                ' extracts nothing.
                 indices(idx) = entries.FindEntry(entryNames(idx), True)
+                If indices(idx) = -1 Then
+                    entries.Close()
+                    Return False
+                End If
             Next idx
 
             ' Clean up
@@ -831,6 +839,8 @@ Namespace Compression
                     End If
                     ' Save the output to a temp file.
                     tempName = Path.GetTempFileName
+                    ' Add this to the list of temp files, so that a rollback removes it too.
+                    tempNames.Add(tempName, fileName)
                     ' GetTempFileName already created an empty file, and Create truncates it.
                     tempFile = File.Open(tempName, FileMode.Create)
                     inStream = archive.GetInputStream(zipEntry)
@@ -853,13 +863,14 @@ Namespace Compression
                     File.SetAttributes(tempName, CType(zipEntry.ExternalFileAttributes, _
                         FileAttributes))
 
-                    ' Add this to the list of temp files.
-                    tempNames.Add(tempName, fileName)
                     pos += 1
                 End While
+            Catch
+                ' An entry that can't be read stops staging, as a failed check does.
+                If Not tempFile Is Nothing Then tempFile.Close()
             Finally
-                ' Runs on every path, and an exception from the loop still propagates after the
-                ' close.
+                ' Runs on every path; an exception from the loop is caught above, and the
+                ' rollback below then runs.
                 archive.Close()
             End Try
 
@@ -873,16 +884,23 @@ Namespace Compression
                 Try
                     While pos < indices.Length
                         tempName = tempNames.Keys(pos)
-                        ' File.Move does not overwrite, so an existing destination is deleted
-                        ' first. With overwrite False the pre-check already found none.
+                        ' File.Move does not overwrite, so an existing destination is moved
+                        ' aside first, beside its temp file, until every entry is in place. With
+                        ' overwrite False the pre-check already found none.
                         If File.Exists(tempNames(tempName)) Then
-                            File.Delete(tempNames(tempName))
+                            File.Move(tempNames(tempName), tempName & ".old")
                         End If
                         If Not Directory.Exists(Path.GetDirectoryName(tempNames(tempName))) Then
                             Directory.CreateDirectory(Path.GetDirectoryName(tempNames(tempName)))
                             dirNames.Add(Path.GetDirectoryName(tempNames(tempName)))
                         End If
-                        File.Move(tempName, tempNames(tempName))
+                        ' A folder entry's name ends in a separator: its folder is made just
+                        ' above, and its empty temp file is not needed.
+                        If tempNames(tempName).EndsWith("\") Then
+                            File.Delete(tempName)
+                        Else
+                            File.Move(tempName, tempNames(tempName))
+                        End If
 
                         pos += 1
                     End While
@@ -894,7 +912,10 @@ Namespace Compression
             ' Empty indices leave pos at 0, which equals Length, so nothing is extracted and True
             ' is returned.
             If pos = indices.Length Then
-                ' Everything went OK.
+                ' Everything went OK, so the files that were overwritten go.
+                For Each tempName In tempNames.Keys
+                    If File.Exists(tempName & ".old") Then File.Delete(tempName & ".old")
+                Next
                 Return True
             Else
                 ' Something went wrong, so clean up.
@@ -925,6 +946,12 @@ Namespace Compression
                             ' Ignore any errors.
                         End Try
                     End If
+                    ' A file that was overwritten comes back.
+                    Try
+                        If File.Exists(tempName & ".old") Then File.Move(tempName & ".old", tempNames(tempName))
+                    Catch
+                        ' Ignore any errors.
+                    End Try
                 Next key
                 Return False
             End If
