@@ -206,7 +206,6 @@ Public Class MainWindow
         ByVal sender As System.Object, _
         ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
 
-        Dim f As AboutHelper = New AboutHelper()
         AboutHelper.ShowDialog()
     End Sub
 
@@ -214,7 +213,6 @@ Public Class MainWindow
         ByVal sender As Object, _
         ByVal e As System.EventArgs) Handles Me.Resize
 
-        Dim nTitleBarHeight As Integer = GetSystemMetrics(SM_CYCAPTION)
         Dim nBorderThickness As Integer = GetSystemMetrics(SM_CYFRAME) * 2
         ' Layout is skipped while minimized, because the computed sizes would fall below zero.
         If Me.WindowState = FormWindowState.Minimized Then
@@ -303,7 +301,6 @@ Public Class MainWindow
             Exit Sub
         End If
 
-        Dim hIconEx As IntPtr
         Dim file As SHFILEINFO
         file = New SHFILEINFO()
         '--- Set the LaunchPad imagelist 
@@ -323,7 +320,7 @@ Public Class MainWindow
         Dim sizKBytes As String = Format(sizBytes / 1024, "#,##0") & " KB"
         ' The display-name, type-name and icon flags are combined, so one call fills both string
         ' buffers and the icon handle.
-        hIconEx = SHGetFileInfo(strFileName, 0, file, Marshal.SizeOf(file), SHGFI_DISPLAYNAME Or SHGFI_SMALLICON Or SHGFI_TYPENAME Or SHGFI_ICON)
+        SHGetFileInfo(strFileName, 0, file, Marshal.SizeOf(file), SHGFI_DISPLAYNAME Or SHGFI_SMALLICON Or SHGFI_TYPENAME Or SHGFI_ICON)
         Dim fileType As String
         '--- Assign the type name which returned from the function. 
         fileType = CStr(file.szTypeName)
@@ -363,7 +360,6 @@ Public Class MainWindow
             If lvLaunchPad.Items.Item(i).Selected = True Then
                 lvLaunchPad.Items.Item(i).Remove()
                 NewSelection = i
-                Dim drb As Boolean = True
                 i = 0
             Else
                 i += 1
@@ -503,8 +499,8 @@ Public Class MainWindow
             MessageBox.Show(My.Resources.IDS_CLEARQMT, MY_HELPER_APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             If MessageBox.Show(My.Resources.IDS_CLEARQ, MY_HELPER_APP_TITLE, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.Yes Then
-                Dim icleared As Integer = PrepQueue.Clear(True)
-                icleared += TransferQueue.Clear(True)
+                PrepQueue.Clear(True)
+                TransferQueue.Clear(True)
                 WriteLog(LOG_FILE, My.Resources.IDS_CLEARQMT)
                 MessageBox.Show(My.Resources.IDS_CLEARQMT, MY_HELPER_APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If

@@ -9,7 +9,6 @@ Module modHelper
     Public Sub StartLWSender(ByVal inArg As String)
 
         Dim hwndSender As IntPtr
-        hwndSender = New IntPtr(0)
 
         hwndSender = FindWindow(vbNullString, "LAUNCH! Web Sender")
 

@@ -723,8 +723,6 @@ ERR_LUSERFUSER:
 
         '  upload the file
         Upload(sFileName)
-
-        Dim lTime As Integer = 0
     End Sub
 
     Public Sub Upload(ByVal sFileName As String)
@@ -741,7 +739,6 @@ ERR_LUSERFUSER:
 
         Dim Mbits As Double
         Dim bWasPassiveTried As Boolean
-        Dim ascenc As System.Text.ASCIIEncoding
 
         bWasPassiveTried = False
 
@@ -796,8 +793,7 @@ ERR_LUSERFUSER:
                     ' our connection we need to send the router any data
                     ' to open the way. The data will not confuse the
                     ' Server since we already issued the command.
-                    ascenc = New System.Text.ASCIIEncoding()
-                    m_DataSocket.Send(ascenc.GetBytes("0"))
+                    m_DataSocket.Send(ASCII.GetBytes("0"))
                 Catch ex As Exception
                     ' Router failure to open up channel probably.
                     System.Threading.Thread.Sleep(100)
@@ -1032,9 +1028,6 @@ ERR_LUSERFUSER:
 
     Protected Function CreateDataSocket() As System.Net.Sockets.Socket
 
-        Dim bFailed As Boolean = False
-
-        Dim sHost As String
         Dim parts(6) As Integer
         Dim port As Integer
         Dim i, iFirstBrace, iSecondBrace As Integer
@@ -1050,7 +1043,6 @@ ERR_LUSERFUSER:
             SendCommand("PASV")
             If m_iRetValue <> 227 Then
                 MessageString = m_sReply
-                bFailed = True
             End If
 
             ' Get the first and last ( position so we can isolate
@@ -1128,7 +1120,6 @@ ERR_LUSERFUSER:
             Next i
 
             ' FORMAT: h1.h2.h3.h4,p1,p2
-            sHost = parts(0) & "." & parts(1) & "." & parts(2) & "." & parts(3)
             '  port is calculated by (p1 * 256) + p2 where p1 and p2 are the last
             '  two digits of the info we got
             port = CInt(parts(4) * 256)

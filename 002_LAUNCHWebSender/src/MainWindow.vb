@@ -157,7 +157,6 @@ Public Class MainWindow
         Dim fileCollection As New ArrayList
         Dim ai As ClassIniFile
 
-        Dim FirstFile As String = ""
         Dim IsEncrypted As Boolean, IsCompressed As Boolean, IsZipped As Boolean
         Dim FilePrefix As String, CompressionLevel As Integer
         Dim CurrentVersion As String
@@ -288,7 +287,7 @@ PPQError:
     ''' <remarks></remarks>
     Public Sub ProcessTransferQ()
         Dim f As ClassIniFile
-        Dim ai As ClassIniFile, si As ClassIniFile
+        Dim ai As ClassIniFile
         Dim doc As String, ret As String
         Dim zipFile As String
         Dim FirewallType As FirewallType
@@ -297,8 +296,7 @@ PPQError:
         Dim IsCompressed As Boolean
         Dim FileSize As Long
         Dim MaxFileSize As Long
-        Dim FirewallUserID As String, FirewallPassword As String
-        Dim URL As String, UseSSL As String
+        Dim URL As String
         Dim TestMode As Boolean = False
         Dim intTransferMode As Integer
 
@@ -593,7 +591,6 @@ ptqError:
         Dim doc As String
         Dim ai As ClassIniFile
         Dim FilePrefix As String
-        Dim URL As String, log As String
         Dim item(1) As ClassHTTP.UploadItem
         Dim ret As String
         Dim p As System.Diagnostics.ProcessStartInfo

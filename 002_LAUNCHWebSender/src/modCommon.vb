@@ -125,7 +125,6 @@ Public Module modCommon
     sw.BaseStream.Seek(0, SeekOrigin.End)
     sw.WriteLine(Buffer)
     sw.Close()
-WriteLogError:
         On Error GoTo 0
     End Sub
 
