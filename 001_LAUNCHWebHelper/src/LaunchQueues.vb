@@ -206,7 +206,7 @@ Public Class LaunchQueues
 
                 'Add Remainder of Jobs to a collection
                 Do While Not sr.EndOfStream
-                    coll.Add(sr.ReadLine().ToString)
+                    coll.Add(sr.ReadLine())
                 Loop
                 sr.Close()
                 sr = Nothing

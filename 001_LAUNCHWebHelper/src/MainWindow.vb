@@ -323,7 +323,7 @@ Public Class MainWindow
         SHGetFileInfo(strFileName, 0, file, Marshal.SizeOf(file), SHGFI_DISPLAYNAME Or SHGFI_SMALLICON Or SHGFI_TYPENAME Or SHGFI_ICON)
         Dim fileType As String
         '--- Assign the type name which returned from the function. 
-        fileType = CStr(file.szTypeName)
+        fileType = file.szTypeName
         '--- Get the system icon 
         Dim icoFile As Icon
         icoFile = System.Drawing.Icon.FromHandle(file.hIcon)

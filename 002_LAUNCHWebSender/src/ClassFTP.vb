@@ -1122,7 +1122,7 @@ ERR_LUSERFUSER:
             ' FORMAT: h1.h2.h3.h4,p1,p2
             '  port is calculated by (p1 * 256) + p2 where p1 and p2 are the last
             '  two digits of the info we got
-            port = CInt(parts(4) * 256)
+            port = parts(4) * 256
             ' The port is p1 * 256 + p2. For (192,168,1,2,19,137) the port is 19 * 256 + 137 =
             ' 5001.
             port = port + parts(5)

@@ -186,7 +186,7 @@ Public Class LaunchQueues
                 If sr.EndOfStream = False Then strItem = sr.ReadLine()
 
                 Do While sr.EndOfStream = False
-                    objCollection.Add(sr.ReadLine.ToString)
+                    objCollection.Add(sr.ReadLine)
                 Loop
 
                 sr.Close() : sr = Nothing
