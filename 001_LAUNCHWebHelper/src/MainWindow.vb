@@ -27,7 +27,7 @@ Public Class MainWindow
     Private Const SM_CYFRAME As Integer = 33
 
     ''' <summary>
-    ''' CharSet.Auto matches the Auto declaration of SHGetFileInfo. The 260 and 80 sizes match the
+    ''' CharSet.Auto matches the Auto declaration of SHGetFileInfo. The MAX_PATH and 80 sizes match the
     ''' fixed string buffers the call fills.
     ''' </summary>
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> _
@@ -35,7 +35,7 @@ Public Class MainWindow
         Public hIcon As IntPtr
         Public iIcon As Integer
         Public dwAttributes As Integer
-        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=260)> _
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=MAX_PATH)> _
         Public szDisplayName As String
         <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=80)> _
         Public szTypeName As String
@@ -308,7 +308,7 @@ Public Class MainWindow
         lvLaunchPad.LargeImageList = imlLaunchPad
         '--- Initialize string to null characters, otherwise the function returns a string of 
         '--- unknown size 
-        file.szDisplayName = New String(Chr(0), 260)
+        file.szDisplayName = New String(Chr(0), MAX_PATH)
         file.szTypeName = New String(Chr(0), 80)
         Dim li_FileInfo As System.IO.FileInfo = New System.IO.FileInfo(strFileName)
         Dim sizBytes As Long = li_FileInfo.Length

@@ -77,7 +77,7 @@ Module modHelper
                 If strAppPath <> "" Then
                     If idenum1.Value.ToString = "Netscape" Then bFoundNetscape = True
                     If InStr(1, GetExePath(idenum1.Key.ToString), System.IO.Path.GetFileName(strBrowserName), CompareMethod.Text) = 0 Then
-                        If ans1 = 7 Then
+                        If ans1 = Windows.Forms.DialogResult.No Then
                             If MessageBox.Show(String.Format(My.Resources.IDS_BROWSERFOUND, idenum1.Value.ToString), MY_HELPER_APP_TITLE, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
                                 WriteLog(LOG_FILE, "User skipped '" & idenum1.Value.ToString & "' registration")
                                 Continue While
