@@ -1132,11 +1132,11 @@ ERR_LUSERFUSER:
 
             '  Connect to the address of the control connection on the
             ' port the server gave us
-            Dim Local As New System.Net.IPEndPoint(CType(m_objClientSocket.RemoteEndPoint, System.Net.IPEndPoint).Address, port)
+            Dim DataEndPoint As New System.Net.IPEndPoint(CType(m_objClientSocket.RemoteEndPoint, System.Net.IPEndPoint).Address, port)
             ' The connection goes to the control connection's remote address, using the port from
             ' the reply.
             Try
-                m_DataSocket.Connect(Local)
+                m_DataSocket.Connect(DataEndPoint)
             Catch exp As Exception
                 MessageString = m_sReply
                 RaiseEvent SetMode(AppMode.modeTransferFail)

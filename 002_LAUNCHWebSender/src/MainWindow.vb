@@ -464,18 +464,18 @@ StartOver:
 
                 '*********************************************************************
             Case TransferMode.modeHTTP
-                Dim Url2 As String, ServerPage As String, UseSSL2 As String
+                Dim ServerHost As String, ServerPage As String, UseSSL As String
                 Dim ServerLogon As String, ServerPassword As String
-                Dim Port2 As Short
+                Dim Port As Short
 
-                Url2 = ai.GetString("LAUNCH", "ServerHost", "")
+                ServerHost = ai.GetString("LAUNCH", "ServerHost", "")
                 ServerPage = ai.GetString("LAUNCH", "ServerPage", "")
-                URL = Url2 & ServerPage
-                UseSSL2 = ai.GetString("LAUNCH", "ServerSSL", "Y")
-                If UCase(UseSSL2) = "Y" Then
-                    Port2 = ai.GetString("LAUNCH", "Port", "443")
+                URL = ServerHost & ServerPage
+                UseSSL = ai.GetString("LAUNCH", "ServerSSL", "Y")
+                If UCase(UseSSL) = "Y" Then
+                    Port = ai.GetString("LAUNCH", "Port", "443")
                 Else
-                    Port2 = ai.GetString("LAUNCH", "Port", "80")
+                    Port = ai.GetString("LAUNCH", "Port", "80")
                 End If
                 ServerLogon = ai.GetString("LAUNCH", "ServerLogin", "")
                 ServerPassword = DeCrypt(ai.GetString("LAUNCH", "ServerPassword", ""))
@@ -491,7 +491,7 @@ StartOver:
 
                 End Select
 
-                MainForm.HTTPTransfer.Initialize(FirewallType, URL, UseSSL2, Port2, ServerLogon, ServerPassword)
+                MainForm.HTTPTransfer.Initialize(FirewallType, URL, UseSSL, Port, ServerLogon, ServerPassword)
                 MainForm.HTTPTransfer.CompressionOn = IsCompressed
                 MainForm.HTTPTransfer.SuccessXferURL = ai.GetString("LAUNCH", "SuccessfulTransferURL", "")
                 MainForm.HTTPTransfer.FailedXferURL = ai.GetString("LAUNCH", "FailedTransferURL", "")
@@ -514,32 +514,32 @@ ptqError:
     End Sub
 
     Private Sub MainWindow_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        Dim s1 As String = ""
-        Dim s2 As String = ""
+        Dim strJob As String = ""
+        Dim strFailedURL As String = ""
 
         If (TypeName(MainForm.HTTPTransfer) <> "Nothing") Then
-            s2 = MainForm.HTTPTransfer.FailedXferURL
+            strFailedURL = MainForm.HTTPTransfer.FailedXferURL
         End If
 
         If (m_cancel_xfering) Or (m_cancel_zipping) Then
             If (MessageBox.Show(My.Resources.IDS_DELETEJOB, My.Application.Info.Title, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes) Then
 
                 If (m_cancel_zipping) Then
-                    s1 = PrepQueue.Remove
+                    strJob = PrepQueue.Remove
                 End If
 
                 If (m_cancel_xfering) Then
-                    s1 = TransferQueue.Remove
+                    strJob = TransferQueue.Remove
                 End If
 
-                If (s1 <> "") Then
-                    DeleteJobFiles(s1)
+                If (strJob <> "") Then
+                    DeleteJobFiles(strJob)
 
                 End If
 
-                If s2 <> "" AndAlso IsWebUrl(s2) Then
+                If strFailedURL <> "" AndAlso IsWebUrl(strFailedURL) Then
                     ' need to open file in browser
-                    Process.Start(s2)
+                    Process.Start(strFailedURL)
                 End If
 
             End If

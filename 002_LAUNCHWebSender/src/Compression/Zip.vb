@@ -492,7 +492,7 @@ Namespace Compression
         ' Returns the names of the files in the specified folder, optionally recursing subfolders.
         Private Shared Function GetFiles(ByVal folder As String, ByVal recursive As Boolean, _
             ByVal excludeHidden As Boolean) As String()
-            Dim files As IO.FileInfo
+            Dim info As IO.FileInfo
             Dim list As New Specialized.StringCollection
             Dim dir As String
             Dim sortable() As String
@@ -512,8 +512,8 @@ Namespace Compression
                 ' Only each file's own Hidden attribute is tested.
                 pos = list.Count - 1
                 While pos >= 0
-                    files = New FileInfo(list(pos))
-                    If (files.Attributes And FileAttributes.Hidden) = FileAttributes.Hidden Then
+                    info = New FileInfo(list(pos))
+                    If (info.Attributes And FileAttributes.Hidden) = FileAttributes.Hidden Then
                         list.RemoveAt(pos)
                     End If
                     pos -= 1
