@@ -303,11 +303,11 @@ PPQError:
         On Error GoTo ptqError
 
 StartOver:
-        While Not Nothing
+        While True
 
             Dim obj As New ClassLicensing(g_TransferMode)
 
-            While Not Nothing
+            While True
 
                 WriteLog(LOG_FILE, My.Resources.IDS_CHECKTRANSQ)
 
